@@ -1,0 +1,4 @@
+Public Interface ICommand
+    Sub Redo()
+    Sub Undo()
+End Interface

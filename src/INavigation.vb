@@ -1,0 +1,4 @@
+Public Interface INavigation
+    Sub Backward()
+    Sub Forward()
+End Interface

@@ -1,0 +1,5 @@
+Public Interface IStationPlan
+    Sub CreateStationPlan()
+    Sub SaveFile(path As String)
+    Sub LoadFile(path As String)
+End Interface

@@ -1,0 +1,32 @@
+Imports System.Text
+
+Namespace UTSModule.Station
+Public Class StationPacketImprint
+
+    Public Sub New()
+        Imprints = New Generic.List(Of String)
+    End Sub
+
+    Public Sub New(ByVal imprintString As String)
+        ' CR becomes Chr(0) rather than being removed. A CRLF line such as "abc" & vbCrLf
+        ' therefore splits into "abc" & Chr(0) and an empty last entry.
+        imprintString = imprintString.Replace(Chr(13), Chr(0))
+        Imprints = imprintString.Split(Chr(10)).ToList
+    End Sub
+
+    Public Property FileName As String
+    Public Property Creator As String
+    Public Property Imprints As Generic.List(Of String)
+
+    Public Overrides Function ToString() As String
+        Dim value As New StringBuilder
+
+        ' Every entry, including the last, gets a trailing CRLF.
+        For Each Imprint In Imprints
+            value.Append(String.Format("{0}{1}", Imprint, vbCrLf))
+        Next
+
+        Return value.ToString()
+    End Function
+End Class
+End Namespace

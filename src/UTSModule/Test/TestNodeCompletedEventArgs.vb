@@ -1,0 +1,21 @@
+Imports UTS_Core.UTSModule.Station
+Imports UTS_Core.UTSModule.Test.Command
+
+Namespace UTSModule.Test
+''' <summary>
+''' Carries a finished test row together with the command result it returned.
+''' </summary>
+Public Class TestNodeCompletedEventArgs
+    Inherits EventArgs
+
+    Public Sub New(ByVal node As RowNode, ByVal testReturn As TestCommandReturn)
+        Me.Node = node
+        Me.TestReturn = testReturn
+    End Sub
+
+    Public Property Node As RowNode
+    Public Property TestReturn As TestCommandReturn
+
+
+End Class
+End Namespace
