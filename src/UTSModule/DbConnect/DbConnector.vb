@@ -509,7 +509,7 @@ Namespace UTSModule.DbConnect
             Dim cmdtext As String
 
             testTime = $"{result.StartTime:yyyy-MM-dd HH:mm:ss}"
-            resultFlag = IIf(result.fw = TestResult.TestResultEnum.Pass, 1, 0)
+            resultFlag = IIf(result.TestResult = TestResult.TestResultEnum.Pass, 1, 0)
             a1String = ""
             internolNo = "-1"
 
@@ -518,7 +518,7 @@ Namespace UTSModule.DbConnect
             End If
 
             cmdtext = $"Call `{dbName}`.`UpdateSnListBarcode`(@barcode,{station.SnListOrder},'{testTime}',{resultFlag},@a1String);"
-            If (result.CustomRecord.ContainsKey("InternalNo") And result.fw = TestResult.TestResultEnum.Pass) Then
+            If (result.CustomRecord.ContainsKey("InternalNo") And result.TestResult = TestResult.TestResultEnum.Pass) Then
                 internolNo = result.CustomRecord("OrderID")
                 cmdtext = $"Call `{dbName}`.`UpdateSnListBarcode_MO`(@barcode,{station.SnListOrder},'{testTime}',{resultFlag},@a1String,{internolNo});"
             End If
@@ -551,7 +551,7 @@ Namespace UTSModule.DbConnect
             Dim dbFilter As String
 
             testTime = $"{result.StartTime:yyyy-MM-dd HH:mm:ss}"
-            resultFlag = IIf(result.fw = TestResult.TestResultEnum.Pass, 1, 0)
+            resultFlag = IIf(result.TestResult = TestResult.TestResultEnum.Pass, 1, 0)
             a1String = ""
             dbFilter = UtsFilterDbName(db.DatabaseType, dbName)
             filedTarget = $"`S{station.SnListOrder}` = '{testTime}',`Result{station.SnListOrder}` = {resultFlag}"
@@ -618,11 +618,11 @@ Namespace UTSModule.DbConnect
             Dim field As Dictionary(Of String, String) = New Dictionary(Of String, String)
             Dim condition As String = $"`{OrderInternalTable.ColNames.ID}` = {result.OrderID}"
             If (station.ArtworkOrder = 1) Then
-                If (orderManager.OrderStatus > OrderStatusEnum.Delivery) Then Exit Sub
+                If (orderManager.OrderStatus > OrderStatusEnum.SnRules) Then Exit Sub
                 field.Add($"{OrderInternalTable.ColNames.OrderStatus}", "4")
                 cmd = db.CmdHelper.DbUpdate(dbName, OrderInternalTable.TableName, field, condition)
                 db.ExecuteNonQuery(cmd)
-                orderManager.OrderStatus = OrderStatusEnum.Producing
+                orderManager.OrderStatus = OrderStatusEnum.ProductionPlan
                 Try
                     GetData("http://data-service.example/api/Common/ClearCache")
                 Catch ex As Exception
@@ -643,11 +643,11 @@ Namespace UTSModule.DbConnect
             Dim field As Dictionary(Of String, String) = New Dictionary(Of String, String)
             Dim condition As String = $"`{OrderInternalTable.ColNames.ID}` = {result.OrderID}"
             If (station.ArtworkOrder = 1) Then
-                If (orderManager.OrderStatus > OrderStatusEnum.Delivery) Then Exit Sub
+                If (orderManager.OrderStatus > OrderStatusEnum.SnRules) Then Exit Sub
                 field.Add($"{OrderInternalTable.ColNames.OrderStatus}", "4")
                 cmd = db.CmdHelper.DbUpdate(localDb, OrderInternalTable.TableName, field, condition)
                 db.ExecuteNonQuery(cmd)
-                orderManager.OrderStatus = OrderStatusEnum.Producing
+                orderManager.OrderStatus = OrderStatusEnum.ProductionPlan
                 If saveCache = True Then
                     Dim remoteCmdHelper As DbCmdHelper = DbCmdHelper.CreateCmdHelper(UtsDb.RemoteDbType)
                     cmd = remoteCmdHelper.DbUpdate(remoteDb, OrderInternalTable.TableName, field, condition)
@@ -907,7 +907,7 @@ Namespace UTSModule.DbConnect
                     Return False
                 End Try
 
-                filed = $"`S{station.SnListOrder}` = '{result.StartTime:yyyy-MM-dd HH:mm:ss}',`Result{station.SnListOrder}` = {IIf(result.fw = TestResult.TestResultEnum.Pass, 1, 0)}"
+                filed = $"`S{station.SnListOrder}` = '{result.StartTime:yyyy-MM-dd HH:mm:ss}',`Result{station.SnListOrder}` = {IIf(result.TestResult = TestResult.TestResultEnum.Pass, 1, 0)}"
                 condition = $"`{SnListTable.ColNames.ProductID}` = '{station.ParentProject.Index}' and `{SnListTable.ColNames.BarCode}` = @barcode"
                 cmd = db.CmdHelper.Update(SnListTable.TableName, filed, condition)
                 db.ClearDbParameter()
@@ -957,7 +957,7 @@ Namespace UTSModule.DbConnect
                     Return False
                 End Try
 
-                filed = $"`S{station.SnListOrder}` = '{result.StartTime:yyyy-MM-dd HH:mm:ss}',`Result{station.SnListOrder}` = {IIf(result.fw = TestResult.TestResultEnum.Pass, 1, 0)}"
+                filed = $"`S{station.SnListOrder}` = '{result.StartTime:yyyy-MM-dd HH:mm:ss}',`Result{station.SnListOrder}` = {IIf(result.TestResult = TestResult.TestResultEnum.Pass, 1, 0)}"
                 condition = $"`{SnListTable.ColNames.ProductID}` = '{station.ParentProject.Index}' and `{SnListTable.ColNames.BarCode}` = @barcode"
                 cmd = db.CmdHelper.DbUpdate(dbName, SnListTable.TableName, filed, condition)
                 db.ClearDbParameter()
@@ -978,7 +978,7 @@ Namespace UTSModule.DbConnect
             Dim saveRemoteError As Boolean
             For i As Integer = 1 To snLst.Count - 1
                 result.DUT_SN = snLst(i)
-                result.fw = TestResult.TestResultEnum.Pass
+                result.TestResult = TestResult.TestResultEnum.Pass
                 result.AddCustomRecord("AssemblySn", String.Empty)
 
                 Dim projectIndex As Integer = SearchProjectIndex(result.DUT_SN)

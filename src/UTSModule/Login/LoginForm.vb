@@ -143,6 +143,7 @@ Public Class LoginForm
         LoadSettings()
         InitForm()
         CheckLicense()
+        If Me.DialogResult = DialogResult.Abort Then Return
         InitConnectParams()
     End Sub
 

@@ -60,7 +60,7 @@ Public Class InternalOrderManager
         End If
         ID = internalOrderID
 
-        Dim orderIDStr As String = queryTable(0)(OrderInternalTable.ColNames.OrderID.ToString).ToString
+        Dim orderIDStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.OrderID.ToString).ToString
         ' Null or unparsable numeric fields fall back to -1, because DBNull becomes empty text and
         ' fails TryParse.
         If Not Integer.TryParse(orderIDStr, OrderID) Then
@@ -68,45 +68,45 @@ Public Class InternalOrderManager
         End If
 
 
-        Dim orderStatusStr As String = queryTable(0)(OrderInternalTable.ColNames.OrderStatus.ToString).ToString
+        Dim orderStatusStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.OrderStatus.ToString).ToString
         If Not Integer.TryParse(orderStatusStr, OrderStatus) Then
             ' An unreadable status falls back to 4, not -1.
             OrderStatus = 4
         End If
 
-        Dim companyIDStr As String = queryTable(0)(OrderInternalTable.ColNames.CompanyID.ToString).ToString
+        Dim companyIDStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.CompanyID.ToString).ToString
         If Not Integer.TryParse(companyIDStr, CompanyID) Then
             CompanyID = -1
         End If
 
-        Dim productID_Str As String = queryTable(0)(OrderInternalTable.ColNames.ProductID.ToString).ToString
+        Dim productID_Str As String = queryTable.Rows(0)(OrderInternalTable.ColNames.ProductID.ToString).ToString
         If Not Integer.TryParse(productID_Str, ProductID) Then
             ProductID = -1
         End If
 
-        Dim productTypeIDStr As String = queryTable(0)(OrderInternalTable.ColNames.ProductTypeID.ToString).ToString
+        Dim productTypeIDStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.ProductTypeID.ToString).ToString
         If Not Integer.TryParse(productTypeIDStr, ProductTypeID) Then
             ProductTypeID = -1
         End If
-        Dim objectiveYieldStr As String = queryTable(0)(OrderInternalTable.ColNames.ObjectiveYield.ToString).ToString
+        Dim objectiveYieldStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.ObjectiveYield.ToString).ToString
         If Not Integer.TryParse(objectiveYieldStr, ObjectiveYield) Then
             ObjectiveYield = -1
         End If
-        Dim objectiveYieldTotalStr As String = queryTable(0)(OrderInternalTable.ColNames.ObjectiveYieldTotal.ToString).ToString
+        Dim objectiveYieldTotalStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.ObjectiveYieldTotal.ToString).ToString
         If Not Integer.TryParse(objectiveYieldTotalStr, ObjectiveYieldTotal) Then
             ObjectiveYieldTotal = -1
         End If
-        Dim createTimeStr As String = queryTable(0)(OrderInternalTable.ColNames.CreateTime.ToString).ToString
+        Dim createTimeStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.CreateTime.ToString).ToString
         If Not Date.TryParse(createTimeStr, CreateTime) Then
             ' Unreadable dates fall back to the current time rather than a sentinel.
             CreateTime = Now
         End If
-        Dim deliveryTimeStr As String = queryTable(0)(OrderInternalTable.ColNames.DeliveryTime.ToString).ToString
+        Dim deliveryTimeStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.DeliveryTime.ToString).ToString
         If Not Date.TryParse(deliveryTimeStr, DeliveryTime) Then
             DeliveryTime = Now
         End If
         ' CStr throws on DBNull here, after all the other fields have already been overwritten.
-        InternalNo = CStr(queryTable(0)(OrderInternalTable.ColNames.InternalNo.ToString))
+        InternalNo = CStr(queryTable.Rows(0)(OrderInternalTable.ColNames.InternalNo.ToString))
     End Sub
 End Class
 End Namespace

@@ -378,18 +378,18 @@ Namespace UTSModule.Project
 
             ' Only the first row is read. Unparsable values fall back to: Index -1, ProductTypeId
             ' -1, EolDate Now, IsValid False, SnType -1, Price 0.
-            If Not Integer.TryParse(dtProject(0)(Customer.ProjectTable.ColNames.ID.ToString).ToString, Me.Index) Then Me.Index = -1
-            If Not Integer.TryParse(dtProject(0)(Customer.ProjectTable.ColNames.ProductTypeID.ToString).ToString, Me.ProductTypeId) Then Me.ProductTypeId = -1
-            Me.Name = dtProject(0)(Customer.ProjectTable.ColNames.ProjectName.ToString).ToString
-            Me.Description = dtProject(0)(Customer.ProjectTable.ColNames.Description.ToString).ToString
-            Me.ImageName = dtProject(0)(Customer.ProjectTable.ColNames.ImageName.ToString).ToString
+            If Not Integer.TryParse(dtProject.Rows(0)(Customer.ProjectTable.ColNames.ID.ToString).ToString, Me.Index) Then Me.Index = -1
+            If Not Integer.TryParse(dtProject.Rows(0)(Customer.ProjectTable.ColNames.ProductTypeID.ToString).ToString, Me.ProductTypeId) Then Me.ProductTypeId = -1
+            Me.Name = dtProject.Rows(0)(Customer.ProjectTable.ColNames.ProjectName.ToString).ToString
+            Me.Description = dtProject.Rows(0)(Customer.ProjectTable.ColNames.Description.ToString).ToString
+            Me.ImageName = dtProject.Rows(0)(Customer.ProjectTable.ColNames.ImageName.ToString).ToString
             ' Date.TryParse reads the text under the current culture.
-            If Not Date.TryParse(dtProject(0)(Customer.ProjectTable.ColNames.EolDate.ToString).ToString, Me.EolDate) Then Me.EolDate = Now
+            If Not Date.TryParse(dtProject.Rows(0)(Customer.ProjectTable.ColNames.EolDate.ToString).ToString, Me.EolDate) Then Me.EolDate = Now
 
-            If Not Boolean.TryParse(dtProject(0)(Customer.ProjectTable.ColNames.IsValid.ToString).ToString, Me.IsValid) Then Me.IsValid = False
-            If Not Integer.TryParse(dtProject(0)(Customer.ProjectTable.ColNames.SnType.ToString).ToString, Me.SnType) Then Me.SnType = -1
-            Me.Remark = dtProject(0)(Customer.ProjectTable.ColNames.Remark.ToString).ToString
-            If Not Decimal.TryParse(dtProject(0)(Customer.ProjectTable.ColNames.Price.ToString).ToString, Me.Price) Then Me.Price = Decimal.Zero
+            If Not Boolean.TryParse(dtProject.Rows(0)(Customer.ProjectTable.ColNames.IsValid.ToString).ToString, Me.IsValid) Then Me.IsValid = False
+            If Not Integer.TryParse(dtProject.Rows(0)(Customer.ProjectTable.ColNames.SnType.ToString).ToString, Me.SnType) Then Me.SnType = -1
+            Me.Remark = dtProject.Rows(0)(Customer.ProjectTable.ColNames.Remark.ToString).ToString
+            If Not Decimal.TryParse(dtProject.Rows(0)(Customer.ProjectTable.ColNames.Price.ToString).ToString, Me.Price) Then Me.Price = Decimal.Zero
         End Sub
 
 

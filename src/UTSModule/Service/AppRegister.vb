@@ -147,7 +147,7 @@ Namespace UTSModule.Service
             Try
                 Using remoteDb = New UTS_Core.Database.DbExecutor(UtsDb.RemoteDbType, UtsDb.RemoteConnString)
                     remoteDb.Open()
-                    remoteDb.ExecuteNonQuery(cmdStr:=cmdStr.ToString)
+                    remoteDb.ExecuteNonQuery(commandText:=cmdStr.ToString)
                     remoteDb.Close()
                 End Using
             Catch ex As Exception
@@ -232,7 +232,7 @@ Namespace UTSModule.Service
                 Using Db = New Database.DbExecutor(UtsDb.LocalDbType, UtsDb.LocalConnString)
                     Db.Open()
                     ' The table definition is requested in the SQLite dialect.
-                    Dim cmdStr As String = AppLogTable.CreateTableString(, Database.DbExecutor.DbTypeEnum.Sqlite)
+                    Dim cmdStr As String = AppLogTable.CreateTableString(UtsDb.RemotePublicDb, Database.DbExecutor.DbTypeEnum.Sqlite)
                     Db.ExecuteNonQuery(cmdStr)
                     Db.Close()
                 End Using
@@ -244,7 +244,7 @@ Namespace UTSModule.Service
             Try
                 Using Db = New Database.DbExecutor(UtsDb.LocalDbType, UtsDb.LocalConnString)
                     Db.Open()
-                    Dim cmdStr As String = AppListTable.CreateTableString(, Database.DbExecutor.DbTypeEnum.Sqlite)
+                    Dim cmdStr As String = AppListTable.CreateTableString(UtsDb.RemotePublicDb, Database.DbExecutor.DbTypeEnum.Sqlite)
                     Db.ExecuteNonQuery(cmdStr)
                     Db.Close()
                 End Using

@@ -3,7 +3,7 @@ Imports UTS_Core.UTSModule.Station
 
 Namespace UTSModule.Station
 Public Class RowNodeCommand
-    Implements ICommand
+    Implements Undo.ICommand
     Private ReadOnly _row As Integer
     Private ReadOnly _rowNode As RowNode
     Public Sub New(rowNode As RowNode, row As Integer, redoString As String)
@@ -12,15 +12,15 @@ Public Class RowNodeCommand
     End Sub
 
 
-    Public Sub Redo() Implements ICommand.Redo
+    Public Sub Redo() Implements Undo.ICommand.Redo
 
     End Sub
 
-    Public Sub Undo() Implements ICommand.Undo
+    Public Sub Undo() Implements Undo.ICommand.Undo
 
     End Sub
 
-    Public Sub Execute() Implements ICommand.Execute
+    Public Sub Execute() Implements Undo.ICommand.Execute
         Redo()
     End Sub
 End Class
@@ -29,7 +29,7 @@ End Class
 ''' Records one structural edit to a RowNode tree so that Undo reverses it and Redo reapplies it.
 ''' </summary>
 Public Class RowNodeCommand2
-    Implements ICommand
+    Implements Undo.ICommand
 
     Private _parentNode As RowNode
     Private _rowNode As RowNode
@@ -61,11 +61,11 @@ Public Class RowNodeCommand2
         _type = type
     End Sub
 
-    Public Sub Execute() Implements ICommand.Execute
+    Public Sub Execute() Implements Undo.ICommand.Execute
         Redo()
     End Sub
 
-    Public Sub Redo() Implements ICommand.Redo
+    Public Sub Redo() Implements Undo.ICommand.Redo
         Select Case _type
             Case ChangeType.Add
                 _parentNode.AddNode(_rowNode)
@@ -100,7 +100,7 @@ Public Class RowNodeCommand2
         End Select
     End Sub
 
-    Public Sub Undo() Implements ICommand.Undo
+    Public Sub Undo() Implements Undo.ICommand.Undo
         Select Case _type
             Case ChangeType.Add
                 _parentNode.RemoveChildNode(_rowNode)

@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Text
 Imports System.Xml
-Imports UTS_Core.UTSModule.Packet
 
 Namespace UTSModule.Station
     ''' <summary>
@@ -71,7 +70,7 @@ Namespace UTSModule.Station
                 .Encoding = New UTF8Encoding(False)
             }
 
-            Using xmlWriter = XmlWriter.Create(path, xSetting)
+            Using xmlWriter = Xml.XmlWriter.Create(path, xSetting)
                 With xmlWriter
                     .WriteStartDocument()
                     .WriteStartElement("UtsStationPlan")

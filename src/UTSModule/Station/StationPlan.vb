@@ -1,5 +1,4 @@
 Imports System.Xml.XPath
-Imports UTS_Core.UTSModule.Packet
 
 Namespace UTSModule.Station
     Public MustInherit Class StationPlan
@@ -14,6 +13,15 @@ Namespace UTSModule.Station
         Public MustOverride Sub SaveFile(ByVal path As String) Implements IStationPlan.SaveFile
 
         Public MustOverride Sub LoadFile(ByVal path As String) Implements IStationPlan.LoadFile
+
+        ''' <summary>
+        ''' The test rows of the plan. A plan without them, such as a packing station's, has none.
+        ''' </summary>
+        Public Overridable ReadOnly Property RowNodes As RowNodeCollection
+            Get
+                Return New RowNode().RowNodes
+            End Get
+        End Property
 
         ''' <summary>
         ''' Packet and its ParentProcessStation must not be Nothing. StationType is read once here

@@ -45,7 +45,7 @@ Public Class StationTestPlan
     Friend Property HeadNode As RowNode
 
     '记录所有行的列表结构,用于Grid对象的绘制
-    Public ReadOnly Property RowNodes As RowNodeCollection
+    Public Overrides ReadOnly Property RowNodes As RowNodeCollection
         Get
             Return HeadNode.RowNodes
         End Get

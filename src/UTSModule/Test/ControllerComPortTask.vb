@@ -370,7 +370,7 @@ Namespace UTSModule.Test
                         .BaudRate = baudRate
                         .DataBits = 8
                         .StopBits = StopBits.One
-                        .Parity = Ports.Parity.None
+                        .Parity = Parity.None
                         .RtsEnable = True
                         .Open()
                     End With

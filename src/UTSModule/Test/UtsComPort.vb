@@ -158,7 +158,7 @@ Namespace UTSModule.Test
         ''' SerialPort raises this event on a secondary thread, so CacheData is filled from that
         ''' thread.
         ''' </summary>
-        Private Sub ComPort_DataReceived(sender As Object, e As SerialDataReceivedEventArgs)
+        Friend Sub ComPort_DataReceived(sender As Object, e As SerialDataReceivedEventArgs)
             Dim receiveBuffer() As Byte = ReceiveData()
             DealReceivedData(receiveBuffer)
         End Sub

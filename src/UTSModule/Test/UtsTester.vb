@@ -3,9 +3,6 @@ Imports UTS_Core.UTSModule.DbConnect
 Imports UTS_Core.UTSModule.Test.Command
 Imports UTS_Core.UTSModule.Test.StatusMonitor
 Imports UTS_Core.UTSModule.Test.StatusMonitor.TestStatusMonitor
-Imports UTS_Core.UTSModule.Test.CommandExecutor
-Imports UTS_Core.UTSModule.Test.Command.Serial
-Imports UTS_Core.UTSModule.Test.Command.System
 
 
 Namespace UTSModule.Test

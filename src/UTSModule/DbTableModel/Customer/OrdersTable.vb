@@ -1,4 +1,3 @@
-Imports UTS_Core.Database.OrmEntity
 Imports UTS_Core.Database.DbExecutor
 Namespace UTSModule.DbTableModel.Customer
 

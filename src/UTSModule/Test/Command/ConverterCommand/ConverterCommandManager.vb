@@ -28,7 +28,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                 Case "FormatString"
                     Return New FormatStringExecutor(command)
                 Case "Compare"
-                    Return New CompareExecutor(command)
+                    Return New CompareCommand.CompareExecutor(command)
                 Case Else
                     Throw New Exception($"Converter集,未知命令 ：{command.Name}")
             End Select

@@ -1,0 +1,90 @@
+Imports UTS_Core.DebugLog
+Imports UTS_Core.UTSModule.Service
+Imports UTS_Core.UTSModule.Station
+
+Namespace UTSModule
+''' <summary>
+''' The program's main window, one per process. Pages that follow the current station register
+''' with it, and it sends the app's messages to the data service.
+''' </summary>
+Public Class UtsAppForm
+    Inherits Form
+
+    Private Shared _utsApp As UtsAppForm
+    Private Shared ReadOnly InitLock As New Object
+
+    Private ReadOnly _stationObservers As New List(Of IProcessStation)
+    Private _processStation As ProcessStation
+    Private _appRegister As AppRegister
+
+    Public Shared Function CreateSingleton() As UtsAppForm
+        If _utsApp Is Nothing Then
+            SyncLock InitLock
+                If _utsApp Is Nothing Then _utsApp = New UtsAppForm
+            End SyncLock
+        End If
+        Return _utsApp
+    End Function
+
+    Private Sub New()
+        Text = My.Application.Info.ProductName
+        Size = New Size(1280, 800)
+    End Sub
+
+    Public ReadOnly Property IsInitialized As Boolean
+    Public ReadOnly Property StationType As ProcessStation.StationTypeEnum
+
+    ''' <summary>
+    ''' Setting the station tells every registered page.
+    ''' </summary>
+    Public Property ProcessStation As ProcessStation
+        Get
+            Return _processStation
+        End Get
+        Set(value As ProcessStation)
+            _processStation = value
+            For Each observer As IProcessStation In _stationObservers
+                observer.StationChanged()
+            Next
+        End Set
+    End Property
+
+    Public Sub AddStatisticsObserver(observer As IProcessStation)
+        If Not _stationObservers.Contains(observer) Then _stationObservers.Add(observer)
+    End Sub
+
+    ''' <summary>
+    ''' Creates the app's local tables and registers the app, local and remote.
+    ''' </summary>
+    Public Sub Initialize(stationType As ProcessStation.StationTypeEnum)
+        _StationType = stationType
+        AppRegister.CreateAppListTable()
+        AppRegister.CreateAppLogTable()
+        _appRegister = New AppRegister(CInt(UtsRegistry.DataServiceIndex), My.Application.Info.ProductName, Application.ProductVersion)
+        _IsInitialized = True
+    End Sub
+
+    ''' <summary>
+    ''' Sends one message to the data service and waits for its reply. A failure is only logged.
+    ''' </summary>
+    Public Sub SendAppMsg(msgType As TaskJsonParam.AppMsgTypes, msg As Dictionary(Of String, String))
+        Try
+            Dim jsonParam As New TaskJsonParam(TaskJsonParam.CmdNamesEnum.AppMsg, String.Empty, My.Application.Info.ProductName)
+            jsonParam.AppInfo.Add("AppMsgType", $"{msgType}")
+            For Each pair As KeyValuePair(Of String, String) In msg
+                jsonParam.AppInfo(pair.Key) = pair.Value
+            Next
+            Using client As New AutsTcpClient(My.Settings.DataServiceHost, My.Settings.DataServicePort)
+                client.Open()
+                client.WriteJsonString(TaskJsonParam.SerializeToJson(jsonParam) & vbCrLf)
+                Dim reply As TaskJsonParam = TaskJsonParam.DeserializeFormJson(client.ReadJsonString())
+                If reply Is Nothing OrElse reply.CmdStatus <> $"{TaskJsonParam.CmdStatusEnum.Pass}" Then
+                    Throw New Exception(If(reply Is Nothing, "No Reply", reply.CmdMsg))
+                End If
+            End Using
+        Catch ex As Exception
+            ApplicationLog.WriteErrorLog($"SendAppMsg {msgType} Error:{ex.Message}")
+        End Try
+    End Sub
+End Class
+End Namespace
