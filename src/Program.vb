@@ -9,6 +9,7 @@ Public Module Program
         Application.EnableVisualStyles()
         Using login As New LoginForm
             If login.ShowDialog() <> DialogResult.OK Then Return
+            UtsAppForm.CreateSingleton().ShowPages(login.UserLoginInfo)
         End Using
         Application.Run(UtsAppForm.CreateSingleton())
     End Sub

@@ -1,4 +1,5 @@
 Imports UTS_Core.DebugLog
+Imports UTS_Core.UTSModule.Login
 Imports UTS_Core.UTSModule.Service
 Imports UTS_Core.UTSModule.Station
 
@@ -48,6 +49,16 @@ Public Class UtsAppForm
             Next
         End Set
     End Property
+
+    ''' <summary>
+    ''' Shows the pages, one to a tab, for the user the login gave.
+    ''' </summary>
+    Public Sub ShowPages(userInfo As UserInfo)
+        Dim pages As New TabControl With {.Dock = DockStyle.Fill}
+        pages.TabPages.Add("StationDesign")
+        Controls.Add(pages)
+        Call New FrmStationDesign().ShowForm(pages.TabPages(0))
+    End Sub
 
     Public Sub AddStatisticsObserver(observer As IProcessStation)
         If Not _stationObservers.Contains(observer) Then _stationObservers.Add(observer)

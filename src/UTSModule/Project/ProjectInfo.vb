@@ -938,11 +938,11 @@ Namespace UTSModule.Project
             localImagePath01 = UtsPath.ProductMasterImagePath(project.ImageName)
             ' Each image is saved to the local cache path before upload, so the local copy and the
             ' remote copy match.
-            project.MasterImage.Save(localImagePath01)
+            project.MasterImage.Save(localImagePath01.Replace("\"c, IO.Path.DirectorySeparatorChar))
             ftpVar.FtpUpload(UtsPath.RemoteProductMasterImagePath(project.ImageName), localImagePath01)
 
             localImagePath02 = UtsPath.ProductPreviewImagePath(project.ImageName)
-            project.PreviewImage.Save(localImagePath02)
+            project.PreviewImage.Save(localImagePath02.Replace("\"c, IO.Path.DirectorySeparatorChar))
             ftpVar.FtpUpload(UtsPath.RemoteProductPreviewImagePath(project.ImageName), localImagePath02)
 
         End Sub

@@ -157,13 +157,13 @@ Public Class FrmStationDesign
                 ' file under the stored name.
                 If String.IsNullOrEmpty(StationPacket.ImageFileName) Then
                     Dim stationImgFilePath As String = String.Format("{0}\{1}.jpg", UtsPath.GetStationPacketResourceDirPath(StationPacket.Name), StationPacket.ParentProcessStation.StationID)
-                    PicStation.Image.Save(stationImgFilePath)
+                    PicStation.Image.Save(stationImgFilePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
                     StationPacket.ImageFileName = String.Format("{0}.jpg", StationPacket.ParentProcessStation.StationID)
 
                 Else
                     '修改产品图像
                     Dim stationImgFilePath As String = String.Format("{0}\{1}", UtsPath.GetStationPacketResourceDirPath(StationPacket.Name), StationPacket.ImageFileName)
-                    PicStation.Image.Save(stationImgFilePath)
+                    PicStation.Image.Save(stationImgFilePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
                 End If
                 ApplicationLog.WriteInfoLog("发布页面切换产品图像完成。")
             Catch ex As Exception

@@ -330,6 +330,10 @@ Public Class StationPacket
         LoadCheckPath(packetPath)
         LoadCheckMd5(packetPath)
         LoadExtractFile(packetPath)
+        UtsPath.StationPacketDirPath = UtsPath.GetStationPacketDirPath(Name)
+        UtsPath.StationPacketInfoPath = UtsPath.GetStationPacketInfoPath(Name)
+        UtsPath.StationPacketResourceDirPath = UtsPath.GetStationPacketResourceDirPath(Name)
+        UtsPath.StationPacketTestPlanDirPath = UtsPath.GetStationPacketTestPlanDirPath(Name)
         ' Reads the extracted copy and overwrites the in-memory fields, including both passwords,
         ' with the file's values.
         LoadFileUpdatePacketInfo(Name)
