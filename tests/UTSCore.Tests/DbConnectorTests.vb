@@ -83,4 +83,83 @@ Public Class DbConnectorTests
         Assert.Equal("1.25", Local($"Select Voltage From {tbName} Where DUT_SN = 'SN-J3-REC'"))
         Assert.Empty(Cached("SN-J3"))
     End Sub
+    ''' <summary>Runs the cached statements on the remote server in their order and marks them sent, as the upload does.</summary>
+    Private Shared Sub Upload()
+        For Each statement In Cached("")
+            Remote(statement)
+        Next
+        Local("Update TBL_Table_CaChe Set IsUpload = 1")
+    End Sub
+
+    <Fact>
+    Public Sub UnreachableRemoteLeavesRowsLocalAndStatementsCached()
+        Dim station = NewStation(903)
+        Dim tbName = TestLogTable.TableName(903, 1)
+        UtsDb.RemoteConnString = RemoteDown
+        Dim result = NewResult("SN-CACHE-1")
+        result.AddCustomRecord("Note", "it's \ ok")
+        DbConnector.SaveTestLog(tbName, station, result)
+        ' Offline, UtsInsert takes this branch: local insert, remote statement cached.
+        DbConnector.UtsInsertToLocal("uts_customer", ProductionLineTable.TableName, New Dictionary(Of String, String) From {{"Name", "Offline1"}})
+
+        Assert.Equal("it's \ ok", Local($"Select Note From {tbName} Where DUT_SN = 'SN-CACHE-1'"))
+        Assert.Equal(1, CInt(Local("Select Result2 From TBL_SnList Where BarCode = 'SN-CACHE-1'")))
+        Assert.Equal(0L, Remote("Select count(*) From uts_customer.TBL_SnList Where BarCode = 'SN-CACHE-1'"))
+        Assert.Single(Cached("Offline1"))
+
+        Upload()
+        Assert.Equal("it's \ ok", Remote($"Select Note From uts_customer.{tbName} Where DUT_SN = 'SN-CACHE-1'"))
+        Assert.Equal(1, CInt(Remote("Select Result2 From uts_customer.TBL_SnList Where BarCode = 'SN-CACHE-1'")))
+        Assert.Equal(1L, Remote("Select count(*) From uts_customer.TBL_ProductionLine Where Name = 'Offline1'"))
+    End Sub
+
+    <Fact>
+    Public Sub OnlyTheLocalDatabaseDropsTheDatabaseName()
+        Assert.Equal(String.Empty, DbConnector.UtsFilterDbName(DbExecutor.DbTypeEnum.Sqlite, "uts_customer"))
+        Assert.Equal("uts_customer", DbConnector.UtsFilterDbName(DbExecutor.DbTypeEnum.Mysql, "uts_customer"))
+    End Sub
+
+    <Fact>
+    Public Sub QuotesAndBackslashesSurviveEachDialect()
+        Const value As String = "O'Neil \ 'x'"
+        Dim field As New Dictionary(Of String, String) From {{"Name", "Quote1"}, {"Description", value}}
+        Using db As New DbExecutor(DbExecutor.DbTypeEnum.Mysql, RemoteUp)
+            db.Open()
+            db.ExecuteNonQuery(db.CmdHelper.DbInsert("uts_customer", ProductionLineTable.TableName, field))
+            db.ExecuteNonQuery(db.CmdHelper.DbUpdate("uts_customer", ProductionLineTable.TableName, New Dictionary(Of String, String) From {{"Remark", value}}, "`Name` = 'Quote1'"))
+        End Using
+        Using db As New DbExecutor(DbExecutor.DbTypeEnum.Sqlite, UtsDb.LocalConnString)
+            db.Open()
+            db.ExecuteNonQuery(db.CmdHelper.Insert(ProductionLineTable.TableName, field))
+            db.ExecuteNonQuery(db.CmdHelper.Update(ProductionLineTable.TableName, New Dictionary(Of String, String) From {{"Remark", value}}, "`Name` = 'Quote1'"))
+        End Using
+        Assert.Equal(value, Remote("Select Description From uts_customer.TBL_ProductionLine Where Name = 'Quote1'"))
+        Assert.Equal(value, Remote("Select Remark From uts_customer.TBL_ProductionLine Where Name = 'Quote1'"))
+        Assert.Equal(value, Local("Select Description From TBL_ProductionLine Where Name = 'Quote1'"))
+        Assert.Equal(value, Local("Select Remark From TBL_ProductionLine Where Name = 'Quote1'"))
+    End Sub
+
+    <Fact>
+    Public Sub TestLogColumnsAreAddedAndWidenedOnAnExistingTable()
+        NewStation(904)
+        Dim tbName = TestLogTable.TableName(904, 1)
+        Dim longSn = New String("A"c, 40)
+        Dim field As New Dictionary(Of String, String) From {{"DUT_SN", longSn}, {"Extra", "12345678901"}}
+        Using db As New DbExecutor(DbExecutor.DbTypeEnum.Mysql, RemoteUp)
+            db.Open()
+            DbConnector.CheckTestLogFiledToRemote(db, "uts_customer", tbName, field)
+            Assert.Empty(DbConnector.GetUnExistsColList(db, "uts_customer", tbName, field.Keys.ToList()))
+        End Using
+        Assert.Equal(40L, Remote($"Select CHARACTER_MAXIMUM_LENGTH From information_schema.COLUMNS Where TABLE_SCHEMA = 'uts_customer' And TABLE_NAME = '{tbName}' And COLUMN_NAME = 'DUT_SN'"))
+        Assert.Equal(16L, Remote($"Select CHARACTER_MAXIMUM_LENGTH From information_schema.COLUMNS Where TABLE_SCHEMA = 'uts_customer' And TABLE_NAME = '{tbName}' And COLUMN_NAME = 'Extra'"))
+
+        ' SQLite can't widen a column: the local side adds the missing one and caches the remote call.
+        Using db As New DbExecutor(DbExecutor.DbTypeEnum.Sqlite, UtsDb.LocalConnString)
+            db.Open()
+            DbConnector.CheckTestLogFiledToLocal(db, "", tbName, field)
+            Assert.Equal({"Missing"}, DbConnector.GetUnExistsColList(db, "", tbName, New List(Of String) From {"DUT_SN", "Extra", "Missing"}))
+        End Using
+        Assert.Single(Cached($"AlterTestLogFiled`('uts_customer','{tbName}','Extra','16')"))
+        Assert.Single(Cached($"AlterTestLogFiled`('uts_customer','{tbName}','DUT_SN','40')"))
+    End Sub
 End Class

@@ -34,12 +34,12 @@ Public MustInherit Class TestDbs
         End Using
     End Function
 
-    ''' <summary>The remote statements waiting in the local cache table that contain the text.</summary>
+    ''' <summary>The remote statements waiting in the local cache table that contain the text, oldest first.</summary>
     Protected Shared Function Cached(text As String) As List(Of String)
         Dim found As New List(Of String)
         Using db As New DbExecutor(DbExecutor.DbTypeEnum.Sqlite, UtsDb.LocalConnString)
             db.Open()
-            For Each row As DataRow In db.ExecuteDataTable("Select SqlCmd From TBL_Table_CaChe", False).Rows
+            For Each row As DataRow In db.ExecuteDataTable("Select SqlCmd From TBL_Table_CaChe Where IsUpload = 0 Order By ID", False).Rows
                 If row(0).ToString().Contains(text) Then found.Add(row(0).ToString())
             Next
         End Using
