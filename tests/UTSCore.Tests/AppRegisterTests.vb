@@ -1,0 +1,48 @@
+Imports UTS_Core.UTSModule
+Imports UTS_Core.UTSModule.Service
+Imports UTS_Core.UTSModule.Station
+
+''' <summary>
+''' The app's registration on its data service, its heartbeat and its log.
+''' </summary>
+<Collection("Ui")>
+Public Class AppRegisterTests
+    Inherits TestDbs
+
+    <Fact>
+    Public Sub InitializeRegistersTheAppAndALaterVersionUpdatesIt()
+        Dim name = Global.UTS_Core.My.Application.Info.ProductName
+        Dim where = $"Where ServiceID = -1 And AppName = '{name}'"
+        UtsAppForm.CreateSingleton().Initialize(ProcessStation.StationTypeEnum.Test)
+        Assert.Equal(Application.ProductVersion, Local($"Select AppVersion From TBL_UTS_Manage_AppList {where}"))
+        Assert.Equal(Application.ProductVersion, Remote($"Select AppVersion From uts_manage.TBL_UTS_Manage_AppList {where}"))
+
+        Local($"Update TBL_UTS_Manage_AppList Set AppVersion = '0.0.1' {where}")
+        Remote($"Update uts_manage.TBL_UTS_Manage_AppList Set AppVersion = '0.0.1' {where}")
+        UtsAppForm.CreateSingleton().Initialize(ProcessStation.StationTypeEnum.Test)
+        Assert.Equal(1L, Local($"Select count(*) From TBL_UTS_Manage_AppList {where}"))
+        Assert.Equal(Application.ProductVersion, Local($"Select AppVersion From TBL_UTS_Manage_AppList {where}"))
+        Assert.Equal(Application.ProductVersion, Remote($"Select AppVersion From uts_manage.TBL_UTS_Manage_AppList {where}"))
+    End Sub
+
+    <Fact>
+    Public Sub HeartbeatAndLogReachTheirTables()
+        AppRegister.CreateAppListTable()
+        AppRegister.CreateAppLogTable()
+        Using app As New AppRegister(42, "LogApp", "1.2.3") With {.AppMsg = "Run 3", .AppStatus = 1, .StationName = "S1"}
+            app.UpdateAliveTime()
+            Assert.Equal("Run 3,Status:Testing", Remote("Select LastInfomation From uts_manage.TBL_UTS_Manage_AppList Where ServiceID = 42"))
+
+            app.AppendErrorLog("it's broken")
+            app.AppendTraceLog("started")
+            app.SaveLogQueueToDb()
+        End Using
+        Assert.Equal("Error", Local("Select LogType From TBL_UTS_Manage_AppLog Where ServiceID = 42 And LogText = 'it''s broken' And StationName = 'S1'"))
+        Dim logInserts = Cached("TBL_UTS_Manage_AppLog")
+        Assert.Equal(2, logInserts.Count)
+        For Each statement In logInserts
+            Remote(statement)
+        Next
+        Assert.Equal(2L, Remote("Select count(*) From uts_manage.TBL_UTS_Manage_AppLog Where ServiceID = 42 And AppName = 'LogApp'"))
+    End Sub
+End Class
