@@ -99,7 +99,11 @@ Namespace UTSModule.Test.Command.ComPortCommand
             Me._serialPort = New SerialPort
 
             With Me._serialPort
+                ' Mono does not implement this setter; 1 is already its default there.
+                Try
                 .ReceivedBytesThreshold = 1
+                Catch ex As NotImplementedException
+                End Try
                 ' Once some data has arrived, a gap of more than 50 ms with no new bytes ends
                 ' ReadBytes early.
                 recevieInterval = 50
