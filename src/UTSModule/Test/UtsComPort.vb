@@ -108,6 +108,8 @@ Namespace UTSModule.Test
 
             ' With zero bytes available this makes an empty array, which the handler treats as
             ' nothing to do.
+            ' Mono's Read waits for data when asked for none, so nothing is read then.
+            If receiveBytes = 0 Then Return New Byte() {}
             Dim ba(receiveBytes - 1) As Byte
             Try
                 Comport.Read(ba, 0, receiveBytes)
