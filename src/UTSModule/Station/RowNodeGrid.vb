@@ -396,7 +396,7 @@ Public Class RowNodeGrid
                 _grd.ComboBox(0).Items.AddRange(Me._errCodeManager.GetAllCodeAndMsg())
             Case 2
                 _grd.ComboBox(0).Items.Clear()
-                ' Commands is not offered here as a row type.
+                ' FixedModule is not offered here as a row type.
                 _grd.ComboBox(0).Items.Add(RowNode.RowTypeEnum.Control)
                 _grd.ComboBox(0).Items.Add(RowNode.RowTypeEnum.Flow)
                 _grd.ComboBox(0).Items.Add(RowNode.RowTypeEnum.Module)
@@ -643,14 +643,14 @@ Public Class RowNodeGrid
 
 
     ''' <summary>
-    ''' For an active row whose type is not Commands, Control or Module, no Return is reached, and
+    ''' For an active row whose type is not Flow, Control or Module, no Return is reached, and
     ''' the function yields the default Color (Color.Empty).
     ''' </summary>
     Public Function setRowTextForeColor(ByVal rowCmdType As String, ByVal isAction As Boolean,
-                                        Optional ByVal rowNodeType As Integer = RowNode.RowTypeEnum.Commands) As Color
+                                        Optional ByVal rowNodeType As Integer = RowNode.RowTypeEnum.Flow) As Color
 
         If isAction Then
-            If rowNodeType = RowNode.RowTypeEnum.Commands Then
+            If rowNodeType = RowNode.RowTypeEnum.Flow Then
                 Select Case rowCmdType
                     Case "System"
                         Return Color.DarkSlateGray
