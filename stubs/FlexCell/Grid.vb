@@ -203,7 +203,6 @@ Public Class Grid
         If Not _combos.ContainsKey(col) Then
             Dim combo As New ComboBox
             AddHandler combo.Control.SelectedIndexChanged, AddressOf ComboChosen
-            AddHandler combo.Control.Leave, AddressOf EditorLeave
             _combos.Add(col, combo)
         End If
         Return _combos(col)
@@ -907,7 +906,8 @@ Public Class Grid
 
     ''' <summary>
     ''' Closes the editor; with commit, its text goes into the cell (a locked combo takes only a
-    ''' chosen item, which ComboChosen writes).
+    ''' chosen item, which ComboChosen writes). A text box closes when it loses the focus, a combo
+    ''' when an item is chosen or the selection moves.
     ''' </summary>
     Private Sub EndEdit(commit As Boolean)
         If _editRow < 0 Then Return
