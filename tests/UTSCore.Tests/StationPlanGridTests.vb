@@ -185,4 +185,57 @@ Public Class StationPlanGridTests
             Assert.Contains("Module label, unique in the plan", editor.Tips.Text)
         End Using
     End Sub
+    <Fact>
+    Public Sub ModuleLabelsAndRecordNamesAreUniqueIgnoringCase()
+        Using editor As New PlanEditor(), boxes As New ModalBoxes
+            Dim grid = editor.PlanGrid
+            grid.Cell(5, Col.Label).Text = "Init"
+            grid.Cell(6, Col.Label).Text = "INIT"
+            Assert.Equal("", grid.Cell(6, Col.Label).Text)
+            Assert.Equal(RowNode.RowTypeEnum.Flow, editor.Plan.RowList(6).RowType)
+
+            grid.Cell(5, Col.RecordName).Text = "volt"
+            grid.Cell(6, Col.RecordName).Text = "Volt"
+            Assert.Equal(("", ""), (grid.Cell(6, Col.RecordName).Text, editor.Plan.RowList(6).RecordName))
+            Assert.Equal({"标签名称[INIT]已存在于5行，请重新输入！", "记录名称[Volt]已存在于5行，请重新输入！"}, boxes.Messages)
+
+            grid.Cell(5, Col.Label).Text = ""
+            Assert.Equal(RowNode.RowTypeEnum.Flow, editor.Plan.RowList(5).RowType)
+            grid.Cell(6, Col.Label).Text = "Init"
+            Assert.Equal(RowNode.RowTypeEnum.Module, editor.Plan.RowList(6).RowType)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FixedModulesCannotBeDeletedMovedOrDisabled()
+        Using editor As New PlanEditor(NumberedPlan()), boxes As New ModalBoxes
+            Dim start = editor.PlanRows()
+            editor.Editor.NodeDel(4, 1)
+            editor.Editor.NodeMoveDown(4, 1)
+            editor.Editor.NodeMoveUp(7, 1)
+            editor.Editor.NodeMoveRight(7, 1)
+            Assert.Equal({"当前级别节点不允许删除"}, boxes.Messages)
+            Assert.Equal(start, editor.PlanRows())
+            Assert.Equal(start, editor.GridRows())
+            Assert.False(editor.Editor.CanUndo())
+
+            PlanEditor.Click(editor.PlanGrid, 4, Col.Action)
+            Assert.Equal("1", editor.PlanGrid.Cell(4, Col.Action).Text)
+            Assert.True(editor.Plan.RowList(4).Action)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MovesPastTheFirstOrLastSiblingDoNothing()
+        Using editor As New PlanEditor(NumberedPlan(extraMainRows:=1))
+            Dim start = editor.PlanRows()
+            editor.Editor.NodeMoveUp(5, 1)
+            editor.Editor.NodeMoveDown(6, 1)
+            editor.Editor.NodeMoveDown(19, 1)
+            editor.Editor.NodeMoveLeft(3, 1)
+            Assert.Equal(start, editor.PlanRows())
+            Assert.Equal(start, editor.GridRows())
+            Assert.False(editor.Editor.CanUndo())
+        End Using
+    End Sub
 End Class
