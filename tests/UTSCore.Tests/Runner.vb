@@ -30,7 +30,7 @@ Friend Module Runner
     ''' <summary>
     ''' The first row of the plan with this label or description.
     ''' </summary>
-    Function Row(station As ProcessStation, text As String) As RowNode
+    Function PlanRow(station As ProcessStation, text As String) As RowNode
         Return Plan(station).RowList.First(Function(n) n.Label = text OrElse n.Description = text)
     End Function
 

@@ -109,7 +109,7 @@ Public Class TesterTests
             Assert.Equal("6", tester.TestResult.CustomRecord("Value"))
             Dim passes = log.PassCount, fails = log.FailCount
 
-            Row(station, "platform").Parameters(0).Value = "False"
+            PlanRow(station, "platform").Parameters(0).Value = "False"
             tester.StartTest()
             lines = log.Lines()
             Assert.DoesNotContain("Done setup step True", lines)
@@ -118,7 +118,7 @@ Public Class TesterTests
             Assert.StartsWith("Fail ", lines(lines.Count - 3))
             Assert.Equal({"Progress 100", "End Fail"}, lines.Skip(lines.Count - 2))
             Assert.Equal(TestResult.TestResultEnum.Fail, tester.TestResult.TestResult)
-            Assert.Same(Row(station, "platform"), tester.TestResult.FailSteps.Single())
+            Assert.Same(PlanRow(station, "platform"), tester.TestResult.FailSteps.Single())
             Assert.Equal("E101", tester.TestResult.ErrCode)
             Assert.Equal((passes, fails + 1), (log.PassCount, log.FailCount))
 
@@ -133,7 +133,7 @@ Public Class TesterTests
     Public Sub DebugRunPausesStepsContinuesAndExits()
         UseLocalDb()
         Dim station = LoadStation("FullTest.xml")
-        Row(station, "read SN").Pause = True
+        PlanRow(station, "read SN").Pause = True
         Dim tester = UtsTester.CreateTester()
         Using log As New TesterLog(tester), boxes As New ModalBoxes
             Dim run As New Thread(AddressOf tester.StartDebugTest)
@@ -164,7 +164,7 @@ Public Class TesterTests
     Public Sub FailingRowIsRetriedAndFailModeDecidesWhetherTheModuleGoesOn()
         Dim station = LoadStation("Retry.xml")
         Dim tester = UtsTester.CreateTester()
-        Dim main = Row(station, "Main")
+        Dim main = PlanRow(station, "Main")
         Using log As New TesterLog(tester)
             tester.TestFailMode = UtsTester.TestFailModeEnum.StepFail
             Assert.False(tester.TestNode(main).ExecuteResult)
@@ -183,7 +183,7 @@ Public Class TesterTests
     Public Sub ControlRowsVariablesAndCallOfACustomModule()
         Dim station = LoadStation("Control.xml")
         Dim tester = UtsTester.CreateTester()
-        Assert.True(tester.TestNode(Row(station, "Main")).ExecuteResult)
+        Assert.True(tester.TestNode(PlanRow(station, "Main")).ExecuteResult)
         Dim records = tester.TestResult.CustomRecord
         Assert.Equal("elseif", records("branch"))
         Assert.Equal("3", records("i"))
