@@ -189,4 +189,16 @@ Public Class TesterTests
         Assert.Equal("3", records("i"))
         Assert.Equal("7", records("sum"))
     End Sub
+    <Fact>
+    Public Sub BracesNameVariablesDoubledOpenBraceIsLiteralAndUnknownNamesAreEmpty()
+        Dim tester = UtsTester.CreateTester()
+        tester.TestResult.ResetTestResult()
+        Dim node As New RowNode With {.CommandType = "Converter", .Command = "GetString", .RecordName = "r{X}",
+                                      .SaveToDb = True, .Description = "D{X}{{"}
+        node.Parameters.Add(New UTSModule.Production.TestCmdParam With {.Value = "V={X} {{b} } {unknown}|{abc"})
+        Dim ret = tester.ExecutePlan(node, New Dictionary(Of String, String) From {{"X", "5"}})
+        Assert.Equal("V=5 {b} } |", ret.RecordValue)
+        Assert.Equal("V=5 {b} } |", tester.TestResult.CustomRecord("r5"))
+        Assert.Equal("D5{", node.Desc4Record)
+    End Sub
 End Class
