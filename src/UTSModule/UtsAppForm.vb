@@ -1,5 +1,6 @@
 Imports UTS_Core.DebugLog
 Imports UTS_Core.UTSModule.Login
+Imports UTS_Core.UTSModule.Project
 Imports UTS_Core.UTSModule.Service
 Imports UTS_Core.UTSModule.Station
 
@@ -55,9 +56,11 @@ Public Class UtsAppForm
     ''' </summary>
     Public Sub ShowPages(userInfo As UserInfo)
         Dim pages As New TabControl With {.Dock = DockStyle.Fill}
+        pages.TabPages.Add("Project")
         pages.TabPages.Add("StationDesign")
         Controls.Add(pages)
-        Call New FrmStationDesign().ShowForm(pages.TabPages(0))
+        Call New FrmProject().ShowForm(pages.TabPages(0), userInfo)
+        Call New FrmStationDesign().ShowForm(pages.TabPages(1))
     End Sub
 
     Public Sub AddStatisticsObserver(observer As IProcessStation)
