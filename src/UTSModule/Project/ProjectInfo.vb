@@ -254,6 +254,8 @@ Namespace UTSModule.Project
                         Me.Remark = xe.InnerText
                     Case "Price"
                         Me.Price = xe.InnerText
+                    Case "SnType"
+                        Me.SnType = xe.InnerText
                     Case "Stations"
                         LoadAllStation(xmlNode.ChildNodes)
                     Case Else
@@ -315,6 +317,8 @@ Namespace UTSModule.Project
                         procStation.DevType = xe.InnerText
                     Case "DevApp"
                         procStation.DevApp = xe.InnerText
+                    Case "SnType"
+                        procStation.SnType = [Enum].Parse(GetType(ProcessStation.SnTypeEnum), xe.InnerText)
                     Case "Description"
                         procStation.Description = xe.InnerText
                     Case "PacketName"
@@ -675,6 +679,7 @@ Namespace UTSModule.Project
                                       )
                 xw.WriteElementString("DevType", procStation.DevType)
                 xw.WriteElementString("DevApp", procStation.DevApp)
+                xw.WriteElementString("SnType", procStation.SnType.ToString)
                 xw.WriteElementString("Description", procStation.Description)
                 xw.WriteElementString("PacketName", procStation.Packet.FileName)
                 xw.WriteEndElement()
@@ -703,6 +708,7 @@ Namespace UTSModule.Project
                 xw.WriteElementString("EolDate", Me.EolDate.ToString)
                 xw.WriteElementString("Remark", Me.Remark)
                 xw.WriteElementString("Price", Me.Price.ToString)
+                xw.WriteElementString("SnType", Me.SnType.ToString)
 
 
                 SaveProjectAllStation(xw)
