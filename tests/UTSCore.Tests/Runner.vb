@@ -1,5 +1,3 @@
-Imports UTS_Core.Database
-Imports UTS_Core.UTSModule
 Imports UTS_Core.UTSModule.Project
 Imports UTS_Core.UTSModule.Station
 Imports UTS_Core.UTSModule.Test
@@ -38,17 +36,4 @@ Friend Module Runner
         Dim command As New TestCommand With {.Type = type, .Name = name, .Parameter = params.ToList()}
         Return TestCommandManger.CreateExecutor(command).Execute()
     End Function
-
-    ''' <summary>
-    ''' Points the local database at a fresh SQLite file holding the SN list that a finished run
-    ''' looks its order up in.
-    ''' </summary>
-    Sub UseLocalDb()
-        Dim file = IO.Path.GetTempFileName()
-        UtsDb.LocalConnString = $"Data Source={file}"
-        Using db As New DbExecutor(UtsDb.LocalDbType, UtsDb.LocalConnString)
-            db.Open()
-            db.ExecuteNonQuery("CREATE TABLE TBL_SnList (ID INTEGER PRIMARY KEY, OrderInternalID INTEGER, ProductID INTEGER, BarCode TEXT)")
-        End Using
-    End Sub
 End Module

@@ -1,4 +1,6 @@
 Imports System.Threading
+Imports UTS_Core.UTSModule.DbConnect
+Imports UTS_Core.UTSModule.DbTableModel.Customer
 Imports UTS_Core.UTSModule.Station
 Imports UTS_Core.UTSModule.Test
 
@@ -8,6 +10,7 @@ Imports UTS_Core.UTSModule.Test
 ''' </summary>
 <Collection("Ui")>
 Public Class TesterTests
+    Inherits TestDbs
 
     ''' <summary>
     ''' Writes down what the tester raises, one line an event, from whichever thread runs the test.
@@ -95,7 +98,6 @@ Public Class TesterTests
 
     <Fact>
     Public Sub FullTestRunsSetupOnceThenMainAndPassOrFail()
-        UseLocalDb()
         Dim station = LoadStation("FullTest.xml")
         Dim tester = UtsTester.CreateTester()
         Using log As New TesterLog(tester)
@@ -130,8 +132,25 @@ Public Class TesterTests
     End Sub
 
     <Fact>
+    Public Sub FinishedRunIsSavedToTheStationsTestLog()
+        Dim station = LoadStation("FullTest.xml")
+        station.ParentProject.Index = 905
+        station.StationID = 1
+        station.SnListOrder = 2
+        Dim tbName = TestLogTable.TableName(905, 1)
+        Remote(TestLogTable.CreateTableString("uts_customer", tbName))
+        DbConnector.UtsCreateTestLogTableToLocal(905, 1)
+        station.Packet.FileName = "TP_905_1.uts"
+        Dim tester = UtsTester.CreateTester()
+        tester.ProcessStation = station
+        tester.StartTest()
+        DbConnector.SaveTestLog(tbName, station, tester.TestResult)
+        Assert.Equal("6", Remote($"Select Value From uts_customer.{tbName} Where DUT_SN = 'SN6001'"))
+        Assert.Equal("6", Local($"Select Value From {tbName} Where DUT_SN = 'SN6001'"))
+    End Sub
+
+    <Fact>
     Public Sub DebugRunPausesStepsContinuesAndExits()
-        UseLocalDb()
         Dim station = LoadStation("FullTest.xml")
         PlanRow(station, "read SN").Pause = True
         Dim tester = UtsTester.CreateTester()
