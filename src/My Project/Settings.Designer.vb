@@ -65,40 +65,31 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>
-        Public Property FtpHost() As String
+        Public ReadOnly Property FtpHost() As String
             Get
                 Return CType(Me("FtpHost"), String)
             End Get
-            Set
-                Me("FtpHost") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>
-        Public Property DataServiceHost() As String
+        Public ReadOnly Property DataServiceHost() As String
             Get
                 Return CType(Me("DataServiceHost"), String)
             End Get
-            Set
-                Me("DataServiceHost") = value
-            End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
          Global.System.Configuration.DefaultSettingValueAttribute("55533")>
-        Public Property DataServicePort() As Integer
+        Public ReadOnly Property DataServicePort() As Integer
             Get
                 Return CType(Me("DataServicePort"), Integer)
             End Get
-            Set
-                Me("DataServicePort") = value
-            End Set
         End Property
     End Class
 End Namespace

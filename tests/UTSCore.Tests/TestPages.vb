@@ -19,7 +19,6 @@ Public MustInherit Class TestPages
     Public Sub New()
         UtsPath.VendorName = $"UTS_test_{Guid.NewGuid:N}"
         UtsFtp.InitConnectParams(2121, "uts", "uts")
-        Global.UTS_Core.My.MySettings.Default.FtpHost = "127.0.0.1"
         IO.Directory.CreateDirectory(Files)
     End Sub
 
