@@ -1934,7 +1934,6 @@ Namespace UTSModule.Station
 
                 Dim TvChildNode As Node = _grd.Tree.FindNode(node.RowListIndex)
                 AddGridTreeNode(TvChildNode, node)
-                newDownNode = node
             Next
 
             _grd.Range(upNode(0).RowListIndex, 0, upNode(0).RowListIndex + upNode.Count - 1,

@@ -1,0 +1,45 @@
+Imports System.Reflection
+Imports UTS_Core.UTSModule.Station
+Imports Col = UTS_Core.UTSModule.Station.StationPlanGrid.ColNames
+
+''' <summary>
+''' Plain slips that gave wrong results in the jobs, each shown through the job that reaches it.
+''' </summary>
+<Collection("Ui")>
+Public Class SlipTests
+
+#Region "Plan grid"
+    ''' <summary>
+    ''' Main's children: an empty row (5), a (6), b (7) and module m (8) with m1-m3 (9-11).
+    ''' </summary>
+    Private Shared Function PlanWithModuleAfterTwoRows() As StationTestPlan
+        Dim plan = PlanEditor.NewPlan()
+        Dim main = plan.RowNodes(2)
+        main.AddNode(New RowNode With {.Description = "a"})
+        main.AddNode(New RowNode With {.Description = "b"})
+        Dim m As New RowNode With {.RowType = RowNode.RowTypeEnum.Module, .Label = "M", .Description = "m"}
+        main.AddNode(m)
+        For i As Integer = 1 To 3
+            m.AddNode(New RowNode With {.Description = $"m{i}"})
+        Next
+        Return plan
+    End Function
+
+    <Fact>
+    Public Sub SeveralRowsMovedUpPastALargerModuleKeepTheirOrder()
+        Using editor As New PlanEditor(PlanWithModuleAfterTwoRows())
+            Dim start = editor.PlanRows()
+            editor.Editor.NodeMoveDown(6, 2)
+            Assert.Equal({"1:m", "2:m1", "2:m2", "2:m3", "1:a", "1:b"}, editor.PlanRows().Skip(5).Take(6))
+            editor.Editor.NodeMoveUp(10, 2)
+            Assert.Equal(start, editor.PlanRows())
+            Assert.Equal(start, editor.GridRows())
+
+            editor.Editor.UndoCommand()
+            editor.Editor.UndoCommand()
+            Assert.Equal(start, editor.PlanRows())
+            Assert.Equal(start, editor.GridRows())
+        End Using
+    End Sub
+#End Region
+End Class
