@@ -41,5 +41,20 @@ Public Class SlipTests
             Assert.Equal(start, editor.GridRows())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub UndoOfADeleteBringsTheLastChildrenAndTheLastRowsBack()
+        Using editor As New PlanEditor(PlanWithModuleAfterTwoRows())
+            Dim start = editor.PlanRows()
+            editor.Editor.NodeDel(9, 3)
+            editor.Editor.NodeDel(editor.PlanGrid.Rows - 1, 1)
+            editor.Editor.UndoCommand()
+            editor.Editor.UndoCommand()
+            Assert.Equal(start, editor.PlanRows())
+            Assert.Equal(start, editor.GridRows())
+            editor.Editor.RedoCommand()
+            Assert.Equal(start.Take(8).Concat(start.Skip(11)), editor.PlanRows())
+        End Using
+    End Sub
 #End Region
 End Class

@@ -1576,14 +1576,17 @@ Namespace UTSModule.Station
         End Sub
         ''' <summary>
         ''' Inserts the new steps as siblings at the selected row's position and mirrors each one in
-        ''' the FlexCell tree. When nodes is given, it supplies the steps in order, and any
+        ''' the FlexCell tree. When nodes is given (the undo of a delete), it supplies the steps in
+        ''' order and they go back under the parent and at the index the first one left, and any
         ''' shortfall is filled with empty flow steps.
         ''' </summary>
         Friend Sub NodeAddCommand(startMoveRow As Integer, rows As Integer, Optional ByVal nodes As List(Of RowNode) = Nothing)
-            Dim currNode As RowNode = _headNode.RowList(startMoveRow - NodeStartRow + 1)
+            Dim currNode As RowNode = If(nodes Is Nothing, _headNode.RowList(startMoveRow - NodeStartRow + 1), nodes(0))
+            Dim parentNode As RowNode = currNode.ParentNode
+            Dim rowIndex As Integer = currNode.RowIndex
 
             Dim lastMoveRow As Integer = startMoveRow + rows
-            Dim parentUIFlowNode As Node = _grd.Tree.FindNode(startMoveRow)
+            Dim parentUIFlowNode As Node = _grd.Tree.FindNode(parentNode.RowListIndex)
 
             LockGridAutoRedraw()
             _uploading = True
@@ -1598,8 +1601,8 @@ Namespace UTSModule.Station
                     newNode = nodes(i - 1)
                 End If
 
-                currNode.ParentNode.InsertNode(currNode.RowIndex, newNode)
-                parentUIFlowNode.Parent.Nodes.Insert(parentUIFlowNode.Index, "")
+                parentNode.InsertNode(rowIndex + i - 1, newNode)
+                parentUIFlowNode.Nodes.Insert(newNode.RowIndex, "")
 
                 UpdateGrid(_grd, newNode.RowListIndex, newNode)
 
@@ -1608,8 +1611,8 @@ Namespace UTSModule.Station
             Next
 
             ' Focus goes to startMoveRow + rows. For example, inserting 2 rows at row 5 focuses
-            ' row 7.
-            _grd.Cell(lastMoveRow, _drawCol).SetFocus()
+            ' row 7; past the last row it falls back to row 0.
+            SetFocus(lastMoveRow, _drawCol)
 
             _uploading = False
             UnLockGridAutoRedraw()
