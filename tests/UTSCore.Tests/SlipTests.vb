@@ -56,5 +56,20 @@ Public Class SlipTests
             Assert.Equal(start.Take(8).Concat(start.Skip(11)), editor.PlanRows())
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ClickOnAModulesIconCollapsesAndExpandsItsRows()
+        Using editor As New PlanEditor(PlanWithModuleAfterTwoRows())
+            Dim grid = editor.PlanGrid
+            Dim bounds = grid.Cell(8, Col.Description).Bounds
+            ' A click as a user does: the pointer on m's icon (level 1), then the grid's Click.
+            Cursor.Position = grid.PointToScreen(New Point(bounds.Left + 2 + 10 + 4, bounds.Top + bounds.Height \ 2))
+            Dim onClick = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+            onClick.Invoke(grid, {EventArgs.Empty})
+            Assert.Equal({True, False, False, False, True}, Enumerable.Range(8, 5).Select(Function(r) grid.Row(r).Visible))
+            onClick.Invoke(grid, {EventArgs.Empty})
+            Assert.True(Enumerable.Range(8, 5).All(Function(r) grid.Row(r).Visible))
+        End Using
+    End Sub
 #End Region
 End Class

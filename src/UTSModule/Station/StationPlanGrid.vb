@@ -142,6 +142,7 @@ Namespace UTSModule.Station
                 RemoveHandler _grd.MouseMove, AddressOf Grid_MouseMove
                 RemoveHandler CType(_grd, Control).MouseLeave, AddressOf Grid_MouseLeave
                 RemoveHandler CType(_grd, Control).MouseEnter, AddressOf Grid_MouseEnter
+                RemoveHandler _grd.Click, AddressOf Grid_Click
                 AddHandler _grd.CellChange, AddressOf Grid_CellChange
                 AddHandler _grd.SelChange, AddressOf Grid_SelChange
                 AddHandler _grd.LeaveCell, AddressOf Grid_LeaveCell
@@ -150,6 +151,7 @@ Namespace UTSModule.Station
                 AddHandler _grd.MouseMove, AddressOf Grid_MouseMove
                 AddHandler CType(_grd, Control).MouseLeave, AddressOf Grid_MouseLeave
                 AddHandler CType(_grd, Control).MouseEnter, AddressOf Grid_MouseEnter
+                AddHandler _grd.Click, AddressOf Grid_Click
                 _grd.ComboBox(ColNames.CommandType).Items.Clear()
                 _grd.ComboBox(ColNames.CommandType).Items.AddRange(_testCmdManager.GetCommandTypes())
                 _grd.ComboBox(ColNames.ErrorCode).Items.Clear()
