@@ -71,5 +71,23 @@ Public Class SlipTests
             Assert.True(Enumerable.Range(8, 5).All(Function(r) grid.Row(r).Visible))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub SavedRowStylesComeBackWithTheirShowFlags()
+        Dim file = IO.Path.GetTempFileName()
+        Try
+            RowNode.InitNodeStyles()
+            Dim flow = RowNode.NodeStyles(RowNode.RowTypeEnum.Flow)
+            flow.ShowRowType = True
+            flow.ShowRecord = False
+            RowNode.SaveNodeStyles(file)
+            RowNode.LoadNodeStyles(file)
+            flow = RowNode.NodeStyles(RowNode.RowTypeEnum.Flow)
+            Assert.Equal((True, False), (flow.ShowRowType, flow.ShowRecord))
+        Finally
+            IO.File.Delete(file)
+            RowNode.InitNodeStyles()
+        End Try
+    End Sub
 #End Region
 End Class

@@ -391,6 +391,9 @@ Namespace UTSModule.Station
                     Case "ImageKey"
                         style.NodeImageKey = xmlElement.InnerText
 
+                    Case "ShowRowType"
+                        style.ShowRowType = CBool(xmlElement.InnerText)
+
                     Case "ShowRecord"
                         style.ShowRecord = CBool(xmlElement.InnerText)
 
@@ -473,7 +476,7 @@ Namespace UTSModule.Station
                     xw.WriteElementString("ForeColor", Style.Value.NodeForeColor.ToArgb.ToString)
                     xw.WriteElementString("BackColor", Style.Value.NodeBackColor.ToArgb.ToString)
                     xw.WriteElementString("ImageKey", Style.Value.NodeImageKey)
-                    If Style.Value.ShowRowType Then xw.WriteElementString("ShowRecord", Style.Value.ShowRowType.ToString)
+                    If Style.Value.ShowRowType Then xw.WriteElementString("ShowRowType", Style.Value.ShowRowType.ToString)
                     If Style.Value.ShowLabel Then xw.WriteElementString("ShowLabel", Style.Value.ShowLabel.ToString)
                     If Style.Value.ShowDescription Then xw.WriteElementString("ShowDescription", Style.Value.ShowDescription.ToString)
                     If Style.Value.ShowAction Then xw.WriteElementString("ShowAction", Style.Value.ShowAction.ToString)
