@@ -1,4 +1,6 @@
 Imports System.Reflection
+Imports UTS_Core.UTSModule
+Imports UTS_Core.UTSModule.Project
 Imports UTS_Core.UTSModule.Station
 Imports Col = UTS_Core.UTSModule.Station.StationPlanGrid.ColNames
 
@@ -88,6 +90,37 @@ Public Class SlipTests
             IO.File.Delete(file)
             RowNode.InitNodeStyles()
         End Try
+    End Sub
+#End Region
+
+#Region "Project and station packet"
+    ''' <summary>
+    ''' Runs a job with the program's folders under a fresh vendor folder, removed afterwards.
+    ''' </summary>
+    Private Shared Sub InOwnFolders(job As Action)
+        Dim vendor = UtsPath.VendorName
+        UtsPath.VendorName = $"UTS_slip_{Guid.NewGuid:N}"
+        Dim dir = $"{UtsPath.SystemDirPath()}\{UtsPath.VendorName}"
+        Try
+            job()
+        Finally
+            UtsPath.VendorName = vendor
+            If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AStationOfUnknownTypeLoadsAsNone()
+        InOwnFolders(
+            Sub()
+                Dim file = UtsPath.ProjectFilePath("P1")
+                Directory.CreateDirectory(file.Substring(0, file.LastIndexOf("\"c)))
+                IO.File.WriteAllText(file, "<Project><Name>P1</Name><Stations>" &
+                    "<Station><StationID>1</StationID><Name>S1</Name><Type>Test</Type></Station>" &
+                    "<Station><StationID>2</StationID><Name>S2</Name><Type>Gauge</Type></Station></Stations></Project>")
+                Dim project As New ProjectInfo(1, "tester", "P1", ProjectInfo.InitializeModeEnum.LocalXmlLoad)
+                Assert.Equal({"Test", "None"}, project.Station.Select(Function(s) s.StationType.ToString()))
+            End Sub)
     End Sub
 #End Region
 End Class

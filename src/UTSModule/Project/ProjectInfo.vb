@@ -300,8 +300,6 @@ Namespace UTSModule.Project
                     Case "Name"
                         procStation.Name = xe.InnerText
                     Case "Type"
-
-                        procStation.StationType = System.Enum.Parse(GetType(ProcessStation.StationTypeEnum), xe.InnerText)
                         If Not [Enum].TryParse(Of ProcessStation.StationTypeEnum)(xe.InnerText, procStation.StationType) Then
                             procStation.StationType = ProcessStation.StationTypeEnum.None
                         End If
