@@ -2,6 +2,7 @@ Imports System.Reflection
 Imports UTS_Core.UTSModule
 Imports UTS_Core.UTSModule.Project
 Imports UTS_Core.UTSModule.Station
+Imports UTS_Core.UTSModule.Test.Command
 Imports Col = UTS_Core.UTSModule.Station.StationPlanGrid.ColNames
 
 ''' <summary>
@@ -121,6 +122,13 @@ Public Class SlipTests
                 Dim project As New ProjectInfo(1, "tester", "P1", ProjectInfo.InitializeModeEnum.LocalXmlLoad)
                 Assert.Equal({"Test", "None"}, project.Station.Select(Function(s) s.StationType.ToString()))
             End Sub)
+    End Sub
+#End Region
+
+#Region "Test commands"
+    <Fact>
+    Public Sub AnEmptyReplyFailsBothNegativeAndPositiveRanges()
+        Assert.False(CompareFunction.ParamDoubleListCompare(New List(Of String), "0", "5", "-5", "-1"))
     End Sub
 #End Region
 End Class

@@ -338,7 +338,7 @@ Public Class CompareFunction
         ' 只有第一个值在空的状况下做判断
         If param.Count = 0 Then
             If Not DoubleCompare("", arrayL(0), arrayH(0)) Then
-                If Not DoubleCompare("", lowerLimit_2(0), upperLimit_2(0)) Then
+                If Not DoubleCompare("", arrayL_2(0), arrayH_2(0)) Then
                     Return False
                 End If
             End If
