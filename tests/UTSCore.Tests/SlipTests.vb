@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports UTS_Core.UTSModule
 Imports UTS_Core.UTSModule.Project
 Imports UTS_Core.UTSModule.Station
-Imports UTS_Core.UTSModule.Test.Command
+Imports UTS_Core.UTSModule.Test
 Imports Col = UTS_Core.UTSModule.Station.StationPlanGrid.ColNames
 
 ''' <summary>
@@ -126,9 +126,17 @@ Public Class SlipTests
 #End Region
 
 #Region "Test commands"
+    Private Shared ReadOnly PortA As String = Environment.GetEnvironmentVariable("PTY_A")
+
     <Fact>
-    Public Sub AnEmptyReplyFailsBothNegativeAndPositiveRanges()
-        Assert.False(CompareFunction.ParamDoubleListCompare(New List(Of String), "0", "5", "-5", "-1"))
+    Public Sub AReplyWithNoValueFailsBothRangesOfUtsWrTextDouble()
+        Assert.True(UtsComportTask.Conn.OpenSerialPort(PortA, 115200))
+        Try
+            Dim reply = Run("UtsComPort", "UTS_WR_Text_Double", "01", "VOL", "", "1000", "0", "5", "-5", "-1")
+            Assert.Equal(("", False), (reply.RecordValue, reply.ExecuteResult))
+        Finally
+            UtsComportTask.Conn.CloseSerialPort()
+        End Try
     End Sub
 #End Region
 End Class
