@@ -20,7 +20,7 @@ Public Class SerialTests
         Assert.Equal("01:00:VOL:3.3", reply.RecordValue)
         Assert.True(Run("ComPort", "Close_CommPort", "DUT").ExecuteResult)
 
-        Dim found = Run("ComPort", "Get_CommPort", "PROBE", "115200,N,8,1", "PING", "StringAndCrlf", "300", "StringAndCrlf", "", "PING")
+        Dim found = Run("ComPort", "Get_CommPort", "PROBE", "115200,N,8,1", "PING", "StringAndCrlf", "300", "StringAndCrlf", "", "PING", "PING")
         Assert.True(found.ExecuteResult)
         Assert.Equal(PortA, found.RecordValue)
         Assert.True(Run("ComPort", "Open_CommPort", "PROBE", "115200,N,8,1", "1000").ExecuteResult)

@@ -129,6 +129,12 @@ Public Class SlipTests
     Private Shared ReadOnly PortA As String = Environment.GetEnvironmentVariable("PTY_A")
 
     <Fact>
+    Public Sub GetCommPortTakesAReplyBetweenItsLowerAndUpperLimit()
+        Dim found = Run("ComPort", "Get_CommPort", "SLIP", "115200,N,8,1", "B", "StringAndCrlf", "300", "StringAndCrlf", "", "A", "C")
+        Assert.Equal((True, PortA), (found.ExecuteResult, found.RecordValue))
+    End Sub
+
+    <Fact>
     Public Sub AReplyWithNoValueFailsBothRangesOfUtsWrTextDouble()
         Assert.True(UtsComportTask.Conn.OpenSerialPort(PortA, 115200))
         Try

@@ -26,7 +26,7 @@ Namespace UTSModule.Test.Command.ComPortCommand
             End If
             _expression = TestCommand.Parameter(6)
             CommandReturn.LowerLimit = TestCommand.Parameter(7)
-            CommandReturn.UpperLimit = TestCommand.Parameter(7)
+            CommandReturn.UpperLimit = TestCommand.Parameter(8)
         End Sub
 
         ''' <summary>
