@@ -135,6 +135,23 @@ Public Class SlipTests
     End Sub
 
     <Fact>
+    Public Sub CommReadJudgesAHexReplyByItsBytes()
+        ' A device that answers hex text with no line end: the test writes it into the cable's far
+        ' end, where the device stand-in sits.
+        Assert.True(Run("ComPort", "Config_Comm_Alias", PortA, "HEX").ExecuteResult)
+        Assert.True(Run("ComPort", "Open_CommPort", "HEX", "115200,N,8,1", "1000").ExecuteResult)
+        Try
+            Using far As New FileStream(Environment.GetEnvironmentVariable("PTY_B"), FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
+                far.Write(Text.Encoding.UTF8.GetBytes("0A FF"), 0, 5)
+            End Using
+            Dim read = Run("ComPort", "Comm_Read", "HEX", "1000", "ByteString", "B0+B1", "265", "265")
+            Assert.Equal((True, "265"), (read.ExecuteResult, read.RecordValue))
+        Finally
+            Run("ComPort", "Close_CommPort", "HEX")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AReplyWithNoValueFailsBothRangesOfUtsWrTextDouble()
         Assert.True(UtsComportTask.Conn.OpenSerialPort(PortA, 115200))
         Try

@@ -111,7 +111,7 @@ Namespace UTSModule.Test.Command.ComPortCommand
 
                         Return CommandReturn
                     End If
-                    recvBytes = ComPort.HexStringToBytes(CommandReturn.RecordValue)
+                    recvBytes = ComPort.HexStringToBytes(System.Text.Encoding.UTF8.GetString(recvBytes))
                     Dim exp1 As String = Expression.StringExpression.ReplaceBytes(recvBytes, _expression)
 
                     If Not Expression.StringExpression.CheckExpressionString(exp1) Then
