@@ -834,7 +834,7 @@ Namespace UTSModule.Test
                 top = top.ParentNode
             End While
             _startTestIndex = node.RowListIndex
-            _endTestIndex = top.RowIndex + top.AllChildCount
+            _endTestIndex = top.RowListIndex + top.AllChildCount
             _testCount = _endTestIndex - _startTestIndex
             DebugMode = True
             _exitTest = False
