@@ -162,4 +162,19 @@ Public Class DbConnectorTests
         Assert.Single(Cached($"AlterTestLogFiled`('uts_customer','{tbName}','Extra','16')"))
         Assert.Single(Cached($"AlterTestLogFiled`('uts_customer','{tbName}','DUT_SN','40')"))
     End Sub
+
+#Region "Slips (issue 7)"
+    <Fact>
+    Public Sub BothSnListsGetTheOrderAndTheAssemblySnThatWereRecorded()
+        Dim station = NewStation(911, ProcessStation.StationTypeEnum.Assem)
+        DbConnector.AddTestLogCols(TestLogTable.TableName(911, 1), New Dictionary(Of String, String) From {{"AssemblySn", "varchar(128)"}})
+        Dim result = NewResult("SN-J11-1")
+        result.AddCustomRecord("AssemblySn", "ASM-11")
+        result.AddCustomRecord("OrderID", "511")
+        DbConnector.SaveTestLog(TestLogTable.TableName(911, 1), station, result)
+        Assert.Equal(511, CInt(Remote("Select OrderInternalID From uts_customer.TBL_SnList Where BarCode = 'SN-J11-1'")))
+        Assert.Equal("ASM-11", Remote("Select AssemblySn From uts_customer.TBL_SnList Where BarCode = 'SN-J11-1'"))
+        Assert.Equal("ASM-11", Local("Select AssemblySn From TBL_SnList Where BarCode = 'SN-J11-1'"))
+    End Sub
+#End Region
 End Class

@@ -518,7 +518,7 @@ Namespace UTSModule.DbConnect
             End If
 
             cmdtext = $"Call `{dbName}`.`UpdateSnListBarcode`(@barcode,{station.SnListOrder},'{testTime}',{resultFlag},@a1String);"
-            If (result.CustomRecord.ContainsKey("InternalNo") And result.TestResult = TestResult.TestResultEnum.Pass) Then
+            If (result.CustomRecord.ContainsKey("OrderID") And result.TestResult = TestResult.TestResultEnum.Pass) Then
                 internolNo = result.CustomRecord("OrderID")
                 cmdtext = $"Call `{dbName}`.`UpdateSnListBarcode_MO`(@barcode,{station.SnListOrder},'{testTime}',{resultFlag},@a1String,{internolNo});"
             End If
@@ -558,6 +558,7 @@ Namespace UTSModule.DbConnect
             orderID = "-1"
 
             If (station.StationType = ProcessStation.StationTypeEnum.Assem) Then
+                a1String = result.CustomRecord("AssemblySn")
                 filedTarget = filedTarget & $",`{SnListTable.ColNames.AssemblySn}` = '{a1String}',`{SnListTable.ColNames.AssemblyTime}` = '{testTime}'"
             End If
             filedCondition = $"`{SnListTable.ColNames.ProductID}` = '{station.ParentProject.Index}' and `{SnListTable.ColNames.BarCode}` = @barcode"
