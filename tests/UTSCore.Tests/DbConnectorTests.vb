@@ -176,5 +176,12 @@ Public Class DbConnectorTests
         Assert.Equal("ASM-11", Remote("Select AssemblySn From uts_customer.TBL_SnList Where BarCode = 'SN-J11-1'"))
         Assert.Equal("ASM-11", Local("Select AssemblySn From TBL_SnList Where BarCode = 'SN-J11-1'"))
     End Sub
+
+    <Fact>
+    Public Sub ABarcodeExistsOnceItIsInTheLocalSnList()
+        Local("Insert into TBL_SnList (OrderID, OrderInternalID, ProductID, BarCode) Values (-1, -1, 912, 'SN-J12-1')")
+        Assert.True(DbConnector.SearchBarcodeExists("SN-J12-1"))
+        Assert.False(DbConnector.SearchBarcodeExists("SN-J12-NONE"))
+    End Sub
 #End Region
 End Class

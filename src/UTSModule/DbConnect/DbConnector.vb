@@ -1226,7 +1226,7 @@ Namespace UTSModule.DbConnect
                 Dim cmd As String = db.CmdHelper.SearchCount(SnListTable.TableName, $"`{SnListTable.ColNames.BarCode}` = @barcode")
                 Try
                     Dim obj As Object = db.ExecuteScalar(cmd)
-                    If obj = 0 Then
+                    If obj > 0 Then
                         exists = True
                     End If
                 Catch ex As Exception
