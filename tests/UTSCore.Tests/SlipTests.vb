@@ -123,6 +123,28 @@ Public Class SlipTests
                 Assert.Equal({"Test", "None"}, project.Station.Select(Function(s) s.StationType.ToString()))
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AnImprintTypedWithCrlfIsReleasedLineByLine()
+        InOwnFolders(
+            Sub()
+                Directory.CreateDirectory(UtsPath.StationDesignDirPath())
+                Dim project As New ProjectInfo(7, "tester", "P7") With {.Index = 7}
+                Dim station As New ProcessStation(project) With {.StationID = 3, .StationType = ProcessStation.StationTypeEnum.Test, .UserId = 7}
+                station.Packet.CreatePacket()
+                ' What the design page's release copies into the packet: the typed imprint and
+                ' the next version.
+                station.Packet.CurrentImprint = New StationPacketImprint("first line" & vbCrLf & "second line")
+                station.Packet.StationVersion += 1
+                ' The archive is in the local packet store before it is uploaded, so the released
+                ' packet loads back even where the upload finds no FTP server.
+                Record.Exception(AddressOf station.Packet.ReleasePacket)
+                Dim reloaded As New ProcessStation(project) With {.StationID = 3, .StationType = ProcessStation.StationTypeEnum.Test}
+                reloaded.Packet.FileName = station.Packet.FileName
+                reloaded.Packet.LoadPacket()
+                Assert.Equal({"first line", "second line"}, reloaded.Packet.HistoryImprints(0).Imprints)
+            End Sub)
+    End Sub
 #End Region
 
 #Region "Test commands"

@@ -8,9 +8,9 @@ Public Class StationPacketImprint
     End Sub
 
     Public Sub New(ByVal imprintString As String)
-        ' CR becomes Chr(0) rather than being removed. A CRLF line such as "abc" & vbCrLf
-        ' therefore splits into "abc" & Chr(0) and an empty last entry.
-        imprintString = imprintString.Replace(Chr(13), Chr(0))
+        ' CR is removed, so a CRLF line such as "abc" & vbCrLf splits into "abc" and an empty
+        ' last entry.
+        imprintString = imprintString.Replace(Chr(13), String.Empty)
         Imprints = imprintString.Split(Chr(10)).ToList
     End Sub
 
