@@ -184,22 +184,4 @@ Public Class SlipTests
         End Try
     End Sub
 #End Region
-
-#Region "Runner"
-    <Fact>
-    Public Sub ARunFromAStepReportsProgressThroughItsModule()
-        UseLocalDb()
-        Dim station = LoadStation("FullTest.xml")
-        Dim tester = UtsTester.CreateTester()
-        Dim progress As New List(Of Integer)
-        Dim onProgress = Sub(sender As Object, e As TestProgressChangedEventArgs) progress.Add(CInt(e.Percent))
-        AddHandler tester.TestProgressChanged, onProgress
-        Try
-            tester.TestBeginWithNode(PlanRow(station, "read SN"))
-        Finally
-            RemoveHandler tester.TestProgressChanged, onProgress
-        End Try
-        Assert.Equal({50, 100}, progress)
-    End Sub
-#End Region
 End Class

@@ -220,4 +220,14 @@ Public Class TesterTests
         Assert.Equal("V=5 {b} } |", tester.TestResult.CustomRecord("r5"))
         Assert.Equal("D5{", node.Desc4Record)
     End Sub
+
+    <Fact>
+    Public Sub ARunFromAStepReportsProgressThroughItsModule()
+        Dim station = LoadStation("FullTest.xml")
+        Dim tester = UtsTester.CreateTester()
+        Using log As New TesterLog(tester)
+            tester.TestBeginWithNode(PlanRow(station, "read SN"))
+            Assert.Equal({"Progress 50", "Progress 100"}, log.Lines().Where(Function(l) l.StartsWith("Progress")))
+        End Using
+    End Sub
 End Class
