@@ -142,6 +142,7 @@ Namespace UTSModule.Station
                 RemoveHandler _grd.MouseMove, AddressOf Grid_MouseMove
                 RemoveHandler CType(_grd, Control).MouseLeave, AddressOf Grid_MouseLeave
                 RemoveHandler CType(_grd, Control).MouseEnter, AddressOf Grid_MouseEnter
+                RemoveHandler _grd.Click, AddressOf Grid_Click
                 AddHandler _grd.CellChange, AddressOf Grid_CellChange
                 AddHandler _grd.SelChange, AddressOf Grid_SelChange
                 AddHandler _grd.LeaveCell, AddressOf Grid_LeaveCell
@@ -150,6 +151,7 @@ Namespace UTSModule.Station
                 AddHandler _grd.MouseMove, AddressOf Grid_MouseMove
                 AddHandler CType(_grd, Control).MouseLeave, AddressOf Grid_MouseLeave
                 AddHandler CType(_grd, Control).MouseEnter, AddressOf Grid_MouseEnter
+                AddHandler _grd.Click, AddressOf Grid_Click
                 _grd.ComboBox(ColNames.CommandType).Items.Clear()
                 _grd.ComboBox(ColNames.CommandType).Items.AddRange(_testCmdManager.GetCommandTypes())
                 _grd.ComboBox(ColNames.ErrorCode).Items.Clear()
@@ -1576,14 +1578,17 @@ Namespace UTSModule.Station
         End Sub
         ''' <summary>
         ''' Inserts the new steps as siblings at the selected row's position and mirrors each one in
-        ''' the FlexCell tree. When nodes is given, it supplies the steps in order, and any
+        ''' the FlexCell tree. When nodes is given (the undo of a delete), it supplies the steps in
+        ''' order and they go back under the parent and at the index the first one left, and any
         ''' shortfall is filled with empty flow steps.
         ''' </summary>
         Friend Sub NodeAddCommand(startMoveRow As Integer, rows As Integer, Optional ByVal nodes As List(Of RowNode) = Nothing)
-            Dim currNode As RowNode = _headNode.RowList(startMoveRow - NodeStartRow + 1)
+            Dim currNode As RowNode = If(nodes Is Nothing, _headNode.RowList(startMoveRow - NodeStartRow + 1), nodes(0))
+            Dim parentNode As RowNode = currNode.ParentNode
+            Dim rowIndex As Integer = currNode.RowIndex
 
             Dim lastMoveRow As Integer = startMoveRow + rows
-            Dim parentUIFlowNode As Node = _grd.Tree.FindNode(startMoveRow)
+            Dim parentUIFlowNode As Node = _grd.Tree.FindNode(parentNode.RowListIndex)
 
             LockGridAutoRedraw()
             _uploading = True
@@ -1598,8 +1603,8 @@ Namespace UTSModule.Station
                     newNode = nodes(i - 1)
                 End If
 
-                currNode.ParentNode.InsertNode(currNode.RowIndex, newNode)
-                parentUIFlowNode.Parent.Nodes.Insert(parentUIFlowNode.Index, "")
+                parentNode.InsertNode(rowIndex + i - 1, newNode)
+                parentUIFlowNode.Nodes.Insert(newNode.RowIndex, "")
 
                 UpdateGrid(_grd, newNode.RowListIndex, newNode)
 
@@ -1608,8 +1613,8 @@ Namespace UTSModule.Station
             Next
 
             ' Focus goes to startMoveRow + rows. For example, inserting 2 rows at row 5 focuses
-            ' row 7.
-            _grd.Cell(lastMoveRow, _drawCol).SetFocus()
+            ' row 7; past the last row it falls back to row 0.
+            SetFocus(lastMoveRow, _drawCol)
 
             _uploading = False
             UnLockGridAutoRedraw()
@@ -1934,7 +1939,6 @@ Namespace UTSModule.Station
 
                 Dim TvChildNode As Node = _grd.Tree.FindNode(node.RowListIndex)
                 AddGridTreeNode(TvChildNode, node)
-                newDownNode = node
             Next
 
             _grd.Range(upNode(0).RowListIndex, 0, upNode(0).RowListIndex + upNode.Count - 1,
