@@ -10,6 +10,7 @@ Imports Col = UTS_Core.UTSModule.Station.StationPlanGrid.ColNames
 ''' </summary>
 <Collection("Ui")>
 Public Class SlipTests
+    Inherits TestDbs
 
 #Region "Plan grid"
     ''' <summary>
@@ -136,9 +137,8 @@ Public Class SlipTests
                 ' the next version.
                 station.Packet.CurrentImprint = New StationPacketImprint("first line" & vbCrLf & "second line")
                 station.Packet.StationVersion += 1
-                ' The archive is in the local packet store before it is uploaded, so the released
-                ' packet loads back even where the upload finds no FTP server.
-                Record.Exception(AddressOf station.Packet.ReleasePacket)
+                UtsFtp.InitConnectParams(2121, "uts", "uts")
+                station.Packet.ReleasePacket()
                 Dim reloaded As New ProcessStation(project) With {.StationID = 3, .StationType = ProcessStation.StationTypeEnum.Test}
                 reloaded.Packet.FileName = station.Packet.FileName
                 reloaded.Packet.LoadPacket()
