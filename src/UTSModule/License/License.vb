@@ -19,11 +19,6 @@ Public Class License
             Return Value("VendorName")
         End Get
     End Property
-    Public ReadOnly Property ExpiryDate As String
-        Get
-            Return Value("ExpiryDate")
-        End Get
-    End Property
     Public ReadOnly Property FtpPort As String
         Get
             Return Value("FtpPort")
@@ -105,7 +100,7 @@ Public Class License
         Next
 
         Dim expiry As Date
-        If Not Date.TryParse(ExpiryDate, expiry) Then Throw New Exception("授权文件无法识别!")
+        If Not Date.TryParse(Value("ExpiryDate"), expiry) Then Throw New Exception("授权文件无法识别!")
         If expiry < Today Then Throw New Exception($"授权已过期:{expiry:yyyy-MM-dd}")
     End Sub
 End Class
