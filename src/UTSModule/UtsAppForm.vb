@@ -19,6 +19,12 @@ Public Class UtsAppForm
     Private _processStation As ProcessStation
     Private _appRegister As AppRegister
 
+    ''' <summary>
+    ''' How often, in milliseconds, the app's alive time is refreshed and its queued log written.
+    ''' </summary>
+    Private Const AliveInterval As Integer = 5000
+    Private WithEvents _aliveTimer As New Timer With {.Interval = AliveInterval}
+
     Public Shared Function CreateSingleton() As UtsAppForm
         If _utsApp Is Nothing Then
             SyncLock InitLock
@@ -58,9 +64,14 @@ Public Class UtsAppForm
         Dim pages As New TabControl With {.Dock = DockStyle.Fill}
         pages.TabPages.Add("Project")
         pages.TabPages.Add("StationDesign")
+        ' The station page registers with this window when it loads, and it loads when its tab is
+        ' first shown: the window opens on that tab and turns to the project page once it has.
+        pages.SelectedIndex = 1
         Controls.Add(pages)
         Call New FrmProject().ShowForm(pages.TabPages(0), userInfo)
-        Call New FrmStationDesign().ShowForm(pages.TabPages(1))
+        Dim stationPage As New FrmStationDesign
+        AddHandler stationPage.Load, Sub() pages.SelectedIndex = 0
+        stationPage.ShowForm(pages.TabPages(1))
     End Sub
 
     Public Sub AddStatisticsObserver(observer As IProcessStation)
@@ -68,7 +79,8 @@ Public Class UtsAppForm
     End Sub
 
     ''' <summary>
-    ''' Creates the app's local tables and registers the app, local and remote.
+    ''' Creates the app's local tables and registers the app, local and remote. From then on the
+    ''' app's alive time is kept current and its queued log written.
     ''' </summary>
     Public Sub Initialize(stationType As ProcessStation.StationTypeEnum)
         _StationType = stationType
@@ -76,6 +88,12 @@ Public Class UtsAppForm
         AppRegister.CreateAppLogTable()
         _appRegister = New AppRegister(CInt(UtsRegistry.DataServiceIndex), My.Application.Info.ProductName, Application.ProductVersion)
         _IsInitialized = True
+        _aliveTimer.Start()
+    End Sub
+
+    Private Sub _aliveTimer_Tick(sender As Object, e As EventArgs) Handles _aliveTimer.Tick
+        _appRegister.UpdateAliveTime()
+        _appRegister.SaveLogQueueToDb()
     End Sub
 
     ''' <summary>

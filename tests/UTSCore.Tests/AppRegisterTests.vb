@@ -1,3 +1,4 @@
+Imports System.Reflection
 Imports UTS_Core.UTSModule
 Imports UTS_Core.UTSModule.Service
 Imports UTS_Core.UTSModule.Station
@@ -44,5 +45,25 @@ Public Class AppRegisterTests
             Remote(statement)
         Next
         Assert.Equal(2L, Remote("Select count(*) From uts_manage.TBL_UTS_Manage_AppLog Where ServiceID = 42 And AppName = 'LogApp'"))
+    End Sub
+
+    <Fact>
+    Public Sub MainWindowKeepsTheAliveTimeAndWritesTheQueuedLog()
+        Dim app = UtsAppForm.CreateSingleton()
+        app.Initialize(ProcessStation.StationTypeEnum.Test)
+        Dim where = $"Where ServiceID = -1 And AppName = '{Global.UTS_Core.My.Application.Info.ProductName}'"
+        Remote($"Update uts_manage.TBL_UTS_Manage_AppList Set LastActiveDateTime = '2000-01-01' {where}")
+        Dim register = CType(GetType(UtsAppForm).GetField("_appRegister", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(app), AppRegister)
+        register.AppendWarningLog("still here")
+
+        Dim alive = Function() CDate(Remote($"Select LastActiveDateTime From uts_manage.TBL_UTS_Manage_AppList {where}")).Year > 2000
+        Dim logged = Function() CLng(Local($"Select count(*) From TBL_UTS_Manage_AppLog {where} And LogText = 'still here'")) = 1
+        Dim giveUp = Now.AddSeconds(11)
+        Do Until (alive() AndAlso logged()) OrElse Now > giveUp
+            Application.DoEvents()
+            Threading.Thread.Sleep(200)
+        Loop
+        Assert.True(alive())
+        Assert.True(logged())
     End Sub
 End Class

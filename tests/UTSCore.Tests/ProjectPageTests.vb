@@ -155,6 +155,33 @@ Public Class ProjectPageTests
     End Sub
 
     <Fact>
+    Public Sub PacketButtonOpensTheStationOnTheStationPage()
+        Seed(AddressOf Remote, "uts_customer.", 9401, "Packets9401", (9411, "New"), (9412, "Released"))
+        Dim released = NewStation(9401, 9412)
+        released.Packet.StationVersion = 3
+        released.Packet.ReleasePacket()
+        Dim pages = MainPages()
+        Dim page = CType(pages.TabPages(0).Controls(0), FrmProject)
+        Dim stationPage = CType(pages.TabPages(1).Controls(0), Station.FrmStationDesign)
+        Using boxes As New ModalBoxes
+            Pick(page.TsBtnLoadProject, ProjectInfo.InitializeModeEnum.RemoteDatabaseLoad, "Packets9401")
+            PlanEditor.Click(page.GrdStations, 1, ProjectStationGrid.ColNameEnum.PacketName)
+            Assert.Equal("New", UtsAppForm.CreateSingleton().ProcessStation.Name)
+            Assert.True(stationPage.Enabled)
+            Assert.StartsWith("TP_9401_9411_REV_00_", stationPage.StationPacket.FileName)
+
+            PlanEditor.Click(page.GrdStations, 2, ProjectStationGrid.ColNameEnum.PacketName)
+            Assert.Equal({"Packets9401", "Released"}, {stationPage.TxtProjectName.Text, stationPage.TxtTestStation.Text})
+            Assert.Equal("3", stationPage.NudStationVersion.Text)
+            stationPage.RtxCurrentImprint.Text = "second release"
+            stationPage.TsBtnReleaseStation.PerformClick()
+            Assert.Equal($"项目站包 {stationPage.StationPacket.FileName} 发布成功!", boxes.Messages.Last())
+        End Using
+        Assert.StartsWith("TP_9401_9412_REV_04_", stationPage.StationPacket.FileName)
+        UtsAppForm.CreateSingleton().Hide()
+    End Sub
+
+    <Fact>
     Public Sub ReleasedProjectReachesTheServerWithItsPictures()
         Dim name = $"Rel{Guid.NewGuid:N}".Substring(0, 20)
         Using host As New Form, boxes As New ModalBoxes

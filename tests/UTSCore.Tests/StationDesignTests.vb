@@ -110,26 +110,57 @@ Public Class StationDesignTests
     End Sub
 
     <Fact>
-    Public Sub StationPageFollowsTheMainWindowsStation()
-        Dim app = UtsAppForm.CreateSingleton()
-        app.ShowPages(User)
-        app.Show()
-        Application.DoEvents()
-        Dim pages = app.Controls.OfType(Of TabControl)().Last()
+    Public Sub StationPageFollowsTheMainWindowsStationBeforeItsTabIsOpened()
+        Dim pages = MainPages()
         Assert.IsType(Of Project.FrmProject)(pages.TabPages(0).Controls(0))
         Dim page = Assert.IsType(Of FrmStationDesign)(pages.TabPages(1).Controls(0))
         Assert.False(page.Enabled)
+        Assert.True(UtsAppForm.CreateSingleton().IsInitialized)
 
-        pages.SelectedIndex = 1
-        Application.DoEvents()
         Dim station = NewStation(9003, 9103)
-        app.ProcessStation = station
+        UtsAppForm.CreateSingleton().ProcessStation = station
         Assert.True(page.Enabled)
         Assert.Same(station.Packet, page.StationPacket)
         Assert.Equal("S9103", page.TxtTestStation.Text)
         Assert.Equal("P9003", page.TxtProjectName.Text)
         Assert.EndsWith(station.Packet.Name, page.Text)
-        app.Hide()
+        UtsAppForm.CreateSingleton().Hide()
+    End Sub
+
+    <Fact>
+    Public Sub ShownPacketTakesTheResourcesAndItsReleaseLeavesTheOthers()
+        Dim shown = NewStation(9007, 9107)
+        Dim createdLast = NewStation(9007, 9117)
+        Dim page = CType(MainPages().TabPages(1).Controls(0), FrmStationDesign)
+        UtsAppForm.CreateSingleton().ProcessStation = shown
+        IO.File.WriteAllText($"{Files}/a.txt", "A")
+        Using boxes As New ModalBoxes
+            Using New FileDialogs($"{Files}/a.txt")
+                page.TsBtnAddResourceFile.PerformClick()
+            End Using
+            Assert.True(IO.File.Exists($"{UtsPath.GetStationPacketResourceDirPath(shown.Packet.Name)}/a.txt"))
+            Assert.False(IO.File.Exists($"{UtsPath.GetStationPacketResourceDirPath(createdLast.Packet.Name)}/a.txt"))
+
+            page.RtxCurrentImprint.Text = "first release"
+            page.TsBtnReleaseStation.PerformClick()
+            Assert.Equal($"项目站包 {shown.Packet.FileName} 发布成功!", boxes.Messages.Last())
+        End Using
+        Assert.True(IO.Directory.Exists(UtsPath.GetStationPacketDirPath(createdLast.Packet.Name)))
+        UtsAppForm.CreateSingleton().Hide()
+    End Sub
+
+    <Fact>
+    Public Sub PacketOfAStationWithNoPlanIsReleasedAndLoadedBack()
+        Dim released = NewStation(9008, 9108, ProcessStation.StationTypeEnum.Assem)
+        released.Packet.StationVersion = 2
+        released.Packet.ReleasePacket()
+        Assert.True(IO.File.Exists(UtsPath.StationPacketPath(9008, 9108, released.Packet.FileName)))
+
+        Dim loaded As New ProcessStation(released.ParentProject) With {.StationID = 9108}
+        loaded.StationType = ProcessStation.StationTypeEnum.Assem
+        loaded.Packet.FileName = released.Packet.FileName
+        loaded.Packet.LoadPacket()
+        Assert.Equal(2, loaded.Packet.StationVersion)
     End Sub
 
 #Region "Rules"

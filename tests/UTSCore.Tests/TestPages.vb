@@ -31,14 +31,23 @@ Public MustInherit Class TestPages
         Return path
     End Function
 
-    ''' <summary>A project with one test station whose packet is created, as the station page gets it.</summary>
-    Protected Shared Function NewStation(projectIndex As Integer, stationId As Integer) As ProcessStation
+    ''' <summary>A project with one station (a test station by default) whose packet is created, as the station page gets it.</summary>
+    Protected Shared Function NewStation(projectIndex As Integer, stationId As Integer, Optional type As ProcessStation.StationTypeEnum = ProcessStation.StationTypeEnum.Test) As ProcessStation
         Dim project As New ProjectInfo(1, "tester", $"P{projectIndex}") With {.Index = projectIndex}
         Dim station As New ProcessStation(project) With {.StationID = stationId, .Name = $"S{stationId}", .UserId = 1}
-        station.StationType = ProcessStation.StationTypeEnum.Test
+        station.StationType = type
         project.Station.Add(station)
         station.Packet.CreatePacket()
         Return station
+    End Function
+
+    ''' <summary>The main window's pages, as the program opens them after the login.</summary>
+    Protected Function MainPages() As TabControl
+        Dim app = UtsAppForm.CreateSingleton()
+        app.ShowPages(User)
+        app.Show()
+        Application.DoEvents()
+        Return app.Controls.OfType(Of TabControl)().Last()
     End Function
 
     ''' <summary>Runs the action once a form of type T is open, on the test's own thread.</summary>

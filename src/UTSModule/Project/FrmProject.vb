@@ -342,6 +342,19 @@ Public Class FrmProject
     Private Sub GrdStations_ButtonClick(ByVal sender As Object, ByVal e As FlexCell.Grid.ButtonClickEventArgs) Handles GrdStations.ButtonClick
         Select Case e.Col
             Case 8 'packet file
+                ' The row's station becomes the main window's current station, with a new packet
+                ' when it has none yet and its released one loaded otherwise.
+                Try
+                    Dim station As ProcessStation = _userProject.Station(GrdStations.Selection.FirstRow - 1)
+                    If String.IsNullOrEmpty(station.Packet.FileName) Then
+                        station.Packet.CreatePacket()
+                    Else
+                        station.Packet.LoadPacket()
+                    End If
+                    UtsAppForm.CreateSingleton().ProcessStation = station
+                Catch ex As Exception
+                    MsgBox(String.Format("Load Packet Error:{0}", ex.Message))
+                End Try
         End Select
 
     End Sub

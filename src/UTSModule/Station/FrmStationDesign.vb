@@ -76,6 +76,11 @@ Public Class FrmStationDesign
         Me.StationPacket = packet
         Enabled = StationPacket IsNot Nothing
         If StationPacket IsNot Nothing Then
+            ' The shown packet is the current one, so resources and releases go to its own folders.
+            UtsPath.StationPacketDirPath = UtsPath.GetStationPacketDirPath(StationPacket.Name)
+            UtsPath.StationPacketInfoPath = UtsPath.GetStationPacketInfoPath(StationPacket.Name)
+            UtsPath.StationPacketResourceDirPath = UtsPath.GetStationPacketResourceDirPath(StationPacket.Name)
+            UtsPath.StationPacketTestPlanDirPath = UtsPath.GetStationPacketTestPlanDirPath(StationPacket.Name)
             ShowFormTitle(StationPacket.Name)
             LoadProjectInitForm()
         End If

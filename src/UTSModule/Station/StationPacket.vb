@@ -308,7 +308,8 @@ Public Class StationPacket
         Dim packetInfoFilePath As String = $"{UtsPath.GetStationPacketInfoPath(packetName)}"
         LoadStationPacketInfoFile(packetInfoFilePath)
         Dim stationRtuFilePath As String = $"{UtsPath.GetStationPacketTestPlanDirPath(packetName)}\Main.xml"
-        StationPlan.LoadFile(stationRtuFilePath)
+        ' A station type with no plan has no plan file.
+        If StationPlan IsNot Nothing Then StationPlan.LoadFile(stationRtuFilePath)
     End Sub
 
     ''' <summary>
@@ -454,13 +455,14 @@ Public Class StationPacket
     End Sub
 
     ''' <summary>
-    ''' Marks the edit status as Saved once both files are written.
+    ''' Marks the edit status as Saved once the info file and, where the station has a plan, the
+    ''' plan file are written.
     ''' </summary>
     Private Sub ReleaseSaveFile(revPacketName As String)
         Dim packetInfoFilePath As String = $"{UtsPath.GetStationPacketInfoPath(revPacketName)}"
         SavePacketInfoFile(packetInfoFilePath)
         Dim stationRtuFilePath As String = $"{UtsPath.GetStationPacketTestPlanDirPath(revPacketName)}\Main.xml"
-        StationPlan.SaveFile(stationRtuFilePath)
+        If StationPlan IsNot Nothing Then StationPlan.SaveFile(stationRtuFilePath)
         StationEditStatusMonitor.StationEditStatus = StationEditStatusMonitor.StationEditStatusEnum.Saved
     End Sub
 
