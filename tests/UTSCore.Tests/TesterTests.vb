@@ -208,6 +208,15 @@ Public Class TesterTests
         Assert.Equal("3", records("i"))
         Assert.Equal("7", records("sum"))
     End Sub
+
+    <Fact>
+    Public Sub IfAndWhileRowsOfACalledModuleReadItsVariables()
+        Dim station = LoadStation("Control.xml")
+        Dim tester = UtsTester.CreateTester()
+        Assert.True(tester.TestNode(PlanRow(station, "Channels")).ExecuteResult)
+        Dim records = tester.TestResult.CustomRecord
+        Assert.Equal({"then", "else", "3"}, {records("pick1"), records("pick3"), records("k")})
+    End Sub
     <Fact>
     Public Sub BracesNameVariablesDoubledOpenBraceIsLiteralAndUnknownNamesAreEmpty()
         Dim tester = UtsTester.CreateTester()

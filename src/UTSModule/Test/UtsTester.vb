@@ -425,9 +425,9 @@ Namespace UTSModule.Test
                 Case "If"
                     ' Only ExecuteResult is copied from the branch result; its tip string and
                     ' record value are not passed on.
-                    ret.ExecuteResult = ExecuteIfControlNode(node).ExecuteResult
+                    ret.ExecuteResult = ExecuteIfControlNode(node, localVariable).ExecuteResult
                 Case "While"
-                    ret.ExecuteResult = ExecuteWhileControlNode(node).ExecuteResult
+                    ret.ExecuteResult = ExecuteWhileControlNode(node, localVariable).ExecuteResult
                 Case Else
                     ret = GetUnknownControlTypeResult(node)
             End Select
@@ -474,7 +474,7 @@ Namespace UTSModule.Test
             Dim ret = ExecuteControlCondition(node, localVariable)
             If ret.ExecuteResult Then
                 ret = ExecuteModuleNode(node, localVariable)
-                If ret.ExecuteResult Then ret = ExecuteWhileControlNode(node)
+                If ret.ExecuteResult Then ret = ExecuteWhileControlNode(node, localVariable)
             Else
                 ' A false condition is the normal way out of the loop, so it counts as success.
                 ret.ExecuteResult = True
@@ -487,7 +487,7 @@ Namespace UTSModule.Test
             ' recording a variable.
             If String.IsNullOrWhiteSpace(node.Command) Then Return ret
             Dim cmd = New TestCommand(node)
-            ReplaceValue(cmd)
+            ReplaceValue(cmd, localVariable)
             Dim exec = TestCommandManger.CreateExecutor(cmd)
             ret = exec.Execute()
             If Not String.IsNullOrWhiteSpace(node.RecordName) Then
