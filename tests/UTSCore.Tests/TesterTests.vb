@@ -117,7 +117,7 @@ Public Class TesterTests
             Assert.DoesNotContain("Done setup step True", lines)
             Assert.Contains("Done fail step True", lines)
             Assert.DoesNotContain("Done pass step True", lines)
-            Assert.StartsWith("Fail ", lines(lines.Count - 3))
+            Assert.Equal("Fail platform", lines(lines.Count - 3))
             Assert.Equal({"Progress 100", "End Fail"}, lines.Skip(lines.Count - 2))
             Assert.Equal(TestResult.TestResultEnum.Fail, tester.TestResult.TestResult)
             Assert.Same(PlanRow(station, "platform"), tester.TestResult.FailSteps.Single())

@@ -757,7 +757,7 @@ Namespace UTSModule.Test
                 _testResult.FailSteps.Add(_testNode)
                 _testResult.ErrCode = _testNode.ErrorCode
                 ExecuteFixedModule(StationTestPlan.FixedModuleEnum.Fail)
-                RaiseEvent TestFail(Me, New TestFailEventArgs(_testNode))
+                RaiseEvent TestFail(Me, New TestFailEventArgs(_testResult.FailSteps.Last))
                 TestStatus = TestStatusEnum.TestFail
                 RaiseEvent TestStatusChanged(Me, New TestStatusChangedEventArgs(TestStatus))
             End If
