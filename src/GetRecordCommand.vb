@@ -60,6 +60,9 @@ Public Class GetRecordCommand
                 dbExecutor.Close()
             Catch ex As Exception
                 err = True '有问题
+                CommandReturn.ExecuteResult = False
+                CommandReturn.RecordValue = ""
+                CommandReturn.ExecuteResultTipString = String.Format("远程数据库查询失败,{0}", ex.Message)
             End Try
         End Using
         Return err

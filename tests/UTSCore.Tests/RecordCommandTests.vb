@@ -36,4 +36,14 @@ Public Class RecordCommandTests
         Assert.Equal("A-2", Local("Select AssemblySn From TBL_SnList Where BarCode = 'SN-R-2'"))
         Assert.Single(Cached("'A-2'"))
     End Sub
+
+    <Fact>
+    Public Sub AFailedRemoteReadFailsTheStepWithATipAndBothReadsTheLocalList()
+        Local("Insert into TBL_SnList (OrderID, OrderInternalID, ProductID, BarCode) Values (-1, -1, 1, 'SN-R-LOCAL')")
+        Dim missing = Run("GetRecord", "SN-R-LOCAL", "AssemblySn", "Remote")
+        Assert.False(missing.ExecuteResult)
+        Assert.NotEmpty(missing.ExecuteResultTipString)
+        Assert.False(Run("GetRecord", "SN-R-LOCAL", "NoSuchField", "").ExecuteResult)
+        Assert.True(Run("GetRecord", "SN-R-LOCAL", "AssemblySn", "Both").ExecuteResult)
+    End Sub
 End Class
