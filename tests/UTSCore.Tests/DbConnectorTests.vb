@@ -175,6 +175,7 @@ Public Class DbConnectorTests
         Assert.Equal(511, CInt(Remote("Select OrderInternalID From uts_customer.TBL_SnList Where BarCode = 'SN-J11-1'")))
         Assert.Equal("ASM-11", Remote("Select AssemblySn From uts_customer.TBL_SnList Where BarCode = 'SN-J11-1'"))
         Assert.Equal("ASM-11", Local("Select AssemblySn From TBL_SnList Where BarCode = 'SN-J11-1'"))
+        Assert.Equal(511, DbConnector.SearchOrderID(911, "SN-J11-1"))
     End Sub
 
     <Fact>

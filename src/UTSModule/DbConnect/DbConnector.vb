@@ -561,10 +561,15 @@ Namespace UTSModule.DbConnect
                 a1String = result.CustomRecord("AssemblySn")
                 filedTarget = filedTarget & $",`{SnListTable.ColNames.AssemblySn}` = '{a1String}',`{SnListTable.ColNames.AssemblyTime}` = '{testTime}'"
             End If
+            If (result.CustomRecord.ContainsKey("OrderID") And result.TestResult = TestResult.TestResultEnum.Pass) Then
+                orderID = result.CustomRecord("OrderID")
+                filedTarget = filedTarget & $",`{SnListTable.ColNames.OrderInternalID}` = @orderID"
+            End If
             filedCondition = $"`{SnListTable.ColNames.ProductID}` = '{station.ParentProject.Index}' and `{SnListTable.ColNames.BarCode}` = @barcode"
             cmd = db.CmdHelper.DbUpdate(dbFilter, SnListTable.TableName, filedTarget, filedCondition)
             db.ClearDbParameter()
             db.AddDbParameter(DbType.AnsiString, "barcode", result.DUT_SN)
+            db.AddDbParameter(DbType.AnsiString, "orderID", orderID)
             db.ExecuteNonQuery(cmd)
 
             If saveCache = True Then
