@@ -117,7 +117,7 @@ Public Class TesterTests
             Assert.DoesNotContain("Done setup step True", lines)
             Assert.Contains("Done fail step True", lines)
             Assert.DoesNotContain("Done pass step True", lines)
-            Assert.StartsWith("Fail ", lines(lines.Count - 3))
+            Assert.Equal("Fail platform", lines(lines.Count - 3))
             Assert.Equal({"Progress 100", "End Fail"}, lines.Skip(lines.Count - 2))
             Assert.Equal(TestResult.TestResultEnum.Fail, tester.TestResult.TestResult)
             Assert.Same(PlanRow(station, "platform"), tester.TestResult.FailSteps.Single())
@@ -207,6 +207,15 @@ Public Class TesterTests
         Assert.Equal("elseif", records("branch"))
         Assert.Equal("3", records("i"))
         Assert.Equal("7", records("sum"))
+    End Sub
+
+    <Fact>
+    Public Sub IfAndWhileRowsOfACalledModuleReadItsVariables()
+        Dim station = LoadStation("Control.xml")
+        Dim tester = UtsTester.CreateTester()
+        Assert.True(tester.TestNode(PlanRow(station, "Channels")).ExecuteResult)
+        Dim records = tester.TestResult.CustomRecord
+        Assert.Equal({"then", "else", "3"}, {records("pick1"), records("pick3"), records("k")})
     End Sub
     <Fact>
     Public Sub BracesNameVariablesDoubledOpenBraceIsLiteralAndUnknownNamesAreEmpty()
