@@ -945,8 +945,11 @@ Public Class Grid
         Focus()
     End Sub
 
+    ''' <summary>
+    ''' Ends a text edit only: Mono raises the hidden text box's Leave late, after a combo opened.
+    ''' </summary>
     Private Sub EditorLeave(sender As Object, e As EventArgs) Handles _textEditor.Leave
-        EndEdit(True)
+        If _editCombo Is Nothing Then EndEdit(True)
     End Sub
 
     Private Sub _textEditor_KeyDown(sender As Object, e As KeyEventArgs) Handles _textEditor.KeyDown

@@ -80,6 +80,13 @@ Public Class PlanEditor
     End Sub
 
     ''' <summary>
+    ''' Types a character into the active cell as a user does; a text cell opens its editor with it.
+    ''' </summary>
+    Public Shared Sub Press(grid As FlexCell.Grid, key As Char)
+        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New KeyPressEventArgs(key)})
+    End Sub
+
+    ''' <summary>
     ''' Opens a combo cell's list and chooses the item; returns the items that were offered.
     ''' </summary>
     Public Shared Function Choose(grid As FlexCell.Grid, row As Integer, col As Integer, item As String) As List(Of String)

@@ -84,6 +84,17 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub AComboOpensAtTheFirstClickAfterTyping()
+        Using editor As New PlanEditor()
+            Dim grid = editor.PlanGrid
+            PlanEditor.Click(grid, 5, Col.Description)
+            PlanEditor.Press(grid, "o"c)
+            PlanEditor.Choose(grid, 5, Col.CommandType, "ComPort")
+            Assert.Equal(("o", "ComPort"), (editor.Plan.RowList(5).Description, editor.Plan.RowList(5).CommandType))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RowCommandsUndoAndRedoKeepGridAndPlanEqual()
         Using editor As New PlanEditor(NumberedPlan(extraMainRows:=2))
             Dim e = editor.Editor
