@@ -180,6 +180,21 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub JumpCallLandsWhereTheModuleIsAfterARowCommand()
+        Using editor As New PlanEditor()
+            Dim grid = editor.PlanGrid
+            grid.Cell(17, Col.Label).Text = "Blink"
+            grid.Cell(5, Col.CommandType).Text = "System"
+            grid.Cell(5, Col.Command).Text = "Call"
+            grid.Cell(5, Col.Parameters).Text = "Blink # # "
+            editor.Editor.NodeDel(11, 1)
+            grid.Cell(5, Col.Description).SetFocus()
+            editor.Editor.JumpCall()
+            Assert.Equal((16, CInt(Col.Label)), (grid.ActiveCell.Row, grid.ActiveCell.Col))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RowPanelShowsTheSelectedRowAndEditsFlowBothWays()
         Using editor As New PlanEditor(NumberedPlan())
             Dim panel = editor.RowGrid

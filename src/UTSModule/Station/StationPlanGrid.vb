@@ -223,6 +223,8 @@ Namespace UTSModule.Station
                     MsgBox("请填写有效的模块名！")
                     Return
                 End If
+                ' Rows move on add, delete and move, so the label table is read afresh.
+                ReflushLabelNames()
                 If IsExistLabelName(paramValue) Then
                     Dim labelRow As Integer = GetLabelNameGridRow(paramValue)
                     _grd.Cell(labelRow, ColNames.Label).SetFocus()
