@@ -211,6 +211,28 @@ Public Class StationPlanGridTests
             Assert.Contains("Module label, unique in the plan", editor.Tips.Text)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PanelEditsAfterAnUndoReachThePlan()
+        Using editor As New PlanEditor(NumberedPlan())
+            editor.PlanGrid.Cell(5, Col.Description).Text = "open port"
+            PlanEditor.Wait(400)
+            editor.Editor.UndoCommand()
+            editor.RowGrid.Cell(RowNodeGrid.RowNames.Description, 2).Text = "clone B"
+            Assert.Equal(("clone B", "clone B"), (editor.PlanGrid.Cell(5, Col.Description).Text, editor.Plan.RowList(5).Description))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PanelFollowsTheSelectionAfterTypingIntoAnEmptyParametersRow()
+        Using editor As New PlanEditor(NumberedPlan())
+            Dim panel = editor.RowGrid
+            PlanEditor.Click(editor.PlanGrid, 5, Col.Description)
+            panel.Cell(RowNodeGrid.RowNames.Parameters, 2).Text = "x"
+            PlanEditor.Click(editor.PlanGrid, 6, Col.Description)
+            Assert.Equal(("6", "r6"), (panel.Cell(RowNodeGrid.RowNames.LineNumber, 2).Text, panel.Cell(RowNodeGrid.RowNames.Description, 2).Text))
+        End Using
+    End Sub
     <Fact>
     Public Sub ModuleLabelsAndRecordNamesAreUniqueIgnoringCase()
         Using editor As New PlanEditor(), boxes As New ModalBoxes

@@ -296,10 +296,10 @@ Public Class RowNodeGrid
                 Case Is >= 16
                     ' Parameter rows start at 16, so row 18 edits Parameters(2). The placeholder
                     ' row 16 shown for a node without parameters falls outside the list and is
-                    ' ignored.
+                    ' ignored like a row with no change type.
                     Dim i As Integer = e.Row - 16
                     If i > Me.ActiveRowNode.Parameters.Count - 1 Then
-                        Exit Sub
+                        Exit Select
                     End If
                     Me.ActiveRowNode.Parameters(i).Value = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.Parameters

@@ -897,7 +897,7 @@ Namespace UTSModule.Station
             ' With SkipEvent set, the row is still updated; only the selection event is held back.
             If SkipEvent Then Return
             Dim evtArg As PlanNodeSelectChangedEventArgs = New PlanNodeSelectChangedEventArgs With {
-            .Node = node,
+            .Node = upNode,
             .LineNumber = rowIdx,
             .LineActionEn = node.Action
             }
