@@ -154,6 +154,24 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub RefusedNamesRecordNoUndoStep()
+        Using editor As New PlanEditor(), boxes As New ModalBoxes
+            Dim grid = editor.PlanGrid
+            Dim node = editor.Plan.RowList(5)
+            grid.Cell(5, Col.Label).Text = "Init"
+            grid.Cell(5, Col.RecordName).Text = "volt"
+            PlanEditor.Wait(400)
+            grid.Cell(6, Col.Label).Text = "INIT"
+            grid.Cell(6, Col.RecordName).Text = "Volt"
+            PlanEditor.Wait(400)
+            editor.Editor.UndoCommand()
+            Assert.Equal(("", ""), (node.Label, node.RecordName))
+            editor.Editor.RedoCommand()
+            Assert.Equal(("Init", "volt"), (node.Label, node.RecordName))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub BackAndForwardThroughSelectionsAndJumpToTheCalledModule()
         Using editor As New PlanEditor()
             Dim grid = editor.PlanGrid

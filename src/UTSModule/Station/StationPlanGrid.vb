@@ -89,6 +89,18 @@ Namespace UTSModule.Station
                 _dicTextChangedRowNode(node.RowListIndex).AfterRowNode = node.Clone
             End If
         End Sub
+        ''' <summary>
+        ''' Takes back the window a refused edit opened: the row's entry goes when it has no after
+        ''' snapshot, and a window left empty records no step.
+        ''' </summary>
+        Private Sub OnUserActionCancel(node As RowNode)
+            If CommandManager.IsRuning Then Return
+            If _dicTextChangedRowNode.ContainsKey(node.RowListIndex) AndAlso
+                _dicTextChangedRowNode(node.RowListIndex).AfterRowNode Is Nothing Then
+                _dicTextChangedRowNode.Remove(node.RowListIndex)
+            End If
+            If _dicTextChangedRowNode.Count = 0 Then _userActionTimer.Stop()
+        End Sub
         Private Sub _userActionTimer_Tick(sender As Object, e As EventArgs) Handles _userActionTimer.Tick
             _userActionTimer.Stop()
             OnUserActionTimeout()
@@ -1139,8 +1151,9 @@ Namespace UTSModule.Station
 
                     ' The duplicate check ignores case and covers all labels. The old text is
                     ' restored under _uploading so the restore does not re-enter this handler.
-                    ' Exits without raising RowNodeTextChanged.
+                    ' Exits without raising RowNodeTextChanged and records no undo step.
                     If (IsExistLabelName(labelName)) Then
+                        OnUserActionCancel(Node)
                         MsgBox(String.Format("标签名称[{0}]已存在于{1}行，请重新输入！",
                                        labelName, GetLabelNameGridRow(labelName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
@@ -1233,6 +1246,7 @@ Namespace UTSModule.Station
                     ' Same rule as for labels: case is ignored, and a taken name is rejected with
                     ' the old text restored.
                     If (IsExistRecordName(recordName)) Then
+                        OnUserActionCancel(Node)
                         MsgBox(String.Format("记录名称[{0}]已存在于{1}行，请重新输入！",
                                        recordName, GetRecordNameGridRow(recordName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
