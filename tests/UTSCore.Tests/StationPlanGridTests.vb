@@ -137,6 +137,20 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub ClearingAModuleIsUndoneLikeADelete()
+        Using editor As New PlanEditor(NumberedPlan(extraMainRows:=2))
+            editor.Editor.NodeMoveRight(6, 2)
+            Dim start = editor.PlanRows()
+            editor.PlanGrid.Cell(5, Col.Description).SetFocus()
+            editor.Editor.NodeClear()
+            Assert.Equal(0, editor.Plan.RowList(5).RowNodes.Count)
+            editor.Editor.UndoCommand()
+            Assert.Equal(start, editor.PlanRows())
+            Assert.Equal(start, editor.GridRows())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextEditsWithinAPauseUndoAsOneStep()
         Using editor As New PlanEditor(NumberedPlan())
             Dim cell = editor.PlanGrid.Cell(5, Col.Description)

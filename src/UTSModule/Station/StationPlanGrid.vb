@@ -1739,13 +1739,13 @@ Namespace UTSModule.Station
                 Exit Sub
             End If
 
-            ' The count is taken before Clear empties the children.
-            Dim allChildCount As Integer = node.AllChildCount
-            node.Clear()
-            If (allChildCount > 0) Then
-                _grd.Tree.SelectedNode.Nodes.Clear()
+            ' Clearing is deleting the child rows, so it runs as a delete command and is undone
+            ' like one.
+            If (node.Children.Count > 0) Then
+                Dim command As New GridNodeDeleteCommand(Me, node.RowListIndex + 1, node.Children.Count, New List(Of RowNode)(node.Children))
+                CommandManager.RunCommand(command)
+                RaiseEvent PlanGridCommandChanged(Nothing, Nothing)
             End If
-            StationEditStatusMonitor.StationEditStatus = StationEditStatusMonitor.StationEditStatusEnum.Changed
         End Sub
 
 
