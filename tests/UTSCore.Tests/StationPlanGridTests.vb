@@ -84,6 +84,17 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub AComboOpensAtTheFirstClickAfterTyping()
+        Using editor As New PlanEditor()
+            Dim grid = editor.PlanGrid
+            PlanEditor.Click(grid, 5, Col.Description)
+            PlanEditor.Press(grid, "o"c)
+            PlanEditor.Choose(grid, 5, Col.CommandType, "ComPort")
+            Assert.Equal(("o", "ComPort"), (editor.Plan.RowList(5).Description, editor.Plan.RowList(5).CommandType))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RowCommandsUndoAndRedoKeepGridAndPlanEqual()
         Using editor As New PlanEditor(NumberedPlan(extraMainRows:=2))
             Dim e = editor.Editor
@@ -126,6 +137,20 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub ClearingAModuleIsUndoneLikeADelete()
+        Using editor As New PlanEditor(NumberedPlan(extraMainRows:=2))
+            editor.Editor.NodeMoveRight(6, 2)
+            Dim start = editor.PlanRows()
+            editor.PlanGrid.Cell(5, Col.Description).SetFocus()
+            editor.Editor.NodeClear()
+            Assert.Equal(0, editor.Plan.RowList(5).RowNodes.Count)
+            editor.Editor.UndoCommand()
+            Assert.Equal(start, editor.PlanRows())
+            Assert.Equal(start, editor.GridRows())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextEditsWithinAPauseUndoAsOneStep()
         Using editor As New PlanEditor(NumberedPlan())
             Dim cell = editor.PlanGrid.Cell(5, Col.Description)
@@ -139,6 +164,24 @@ Public Class StationPlanGridTests
             Assert.False(editor.Editor.CanUndo())
             editor.Editor.RedoCommand()
             Assert.Equal(("open", "open"), (cell.Text, editor.Plan.RowList(5).Description))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RefusedNamesRecordNoUndoStep()
+        Using editor As New PlanEditor(), boxes As New ModalBoxes
+            Dim grid = editor.PlanGrid
+            Dim node = editor.Plan.RowList(5)
+            grid.Cell(5, Col.Label).Text = "Init"
+            grid.Cell(5, Col.RecordName).Text = "volt"
+            PlanEditor.Wait(400)
+            grid.Cell(6, Col.Label).Text = "INIT"
+            grid.Cell(6, Col.RecordName).Text = "Volt"
+            PlanEditor.Wait(400)
+            editor.Editor.UndoCommand()
+            Assert.Equal(("", ""), (node.Label, node.RecordName))
+            editor.Editor.RedoCommand()
+            Assert.Equal(("Init", "volt"), (node.Label, node.RecordName))
         End Using
     End Sub
 
@@ -169,6 +212,21 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub JumpCallLandsWhereTheModuleIsAfterARowCommand()
+        Using editor As New PlanEditor()
+            Dim grid = editor.PlanGrid
+            grid.Cell(17, Col.Label).Text = "Blink"
+            grid.Cell(5, Col.CommandType).Text = "System"
+            grid.Cell(5, Col.Command).Text = "Call"
+            grid.Cell(5, Col.Parameters).Text = "Blink # # "
+            editor.Editor.NodeDel(11, 1)
+            grid.Cell(5, Col.Description).SetFocus()
+            editor.Editor.JumpCall()
+            Assert.Equal((16, CInt(Col.Label)), (grid.ActiveCell.Row, grid.ActiveCell.Col))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub RowPanelShowsTheSelectedRowAndEditsFlowBothWays()
         Using editor As New PlanEditor(NumberedPlan())
             Dim panel = editor.RowGrid
@@ -183,6 +241,28 @@ Public Class StationPlanGridTests
 
             PlanEditor.Click(panel, RowNodeGrid.RowNames.Label, 2)
             Assert.Contains("Module label, unique in the plan", editor.Tips.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PanelEditsAfterAnUndoReachThePlan()
+        Using editor As New PlanEditor(NumberedPlan())
+            editor.PlanGrid.Cell(5, Col.Description).Text = "open port"
+            PlanEditor.Wait(400)
+            editor.Editor.UndoCommand()
+            editor.RowGrid.Cell(RowNodeGrid.RowNames.Description, 2).Text = "clone B"
+            Assert.Equal(("clone B", "clone B"), (editor.PlanGrid.Cell(5, Col.Description).Text, editor.Plan.RowList(5).Description))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PanelFollowsTheSelectionAfterTypingIntoAnEmptyParametersRow()
+        Using editor As New PlanEditor(NumberedPlan())
+            Dim panel = editor.RowGrid
+            PlanEditor.Click(editor.PlanGrid, 5, Col.Description)
+            panel.Cell(RowNodeGrid.RowNames.Parameters, 2).Text = "x"
+            PlanEditor.Click(editor.PlanGrid, 6, Col.Description)
+            Assert.Equal(("6", "r6"), (panel.Cell(RowNodeGrid.RowNames.LineNumber, 2).Text, panel.Cell(RowNodeGrid.RowNames.Description, 2).Text))
         End Using
     End Sub
     <Fact>

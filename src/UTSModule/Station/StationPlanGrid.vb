@@ -89,6 +89,18 @@ Namespace UTSModule.Station
                 _dicTextChangedRowNode(node.RowListIndex).AfterRowNode = node.Clone
             End If
         End Sub
+        ''' <summary>
+        ''' Takes back the window a refused edit opened: the row's entry goes when it has no after
+        ''' snapshot, and a window left empty records no step.
+        ''' </summary>
+        Private Sub OnUserActionCancel(node As RowNode)
+            If CommandManager.IsRuning Then Return
+            If _dicTextChangedRowNode.ContainsKey(node.RowListIndex) AndAlso
+                _dicTextChangedRowNode(node.RowListIndex).AfterRowNode Is Nothing Then
+                _dicTextChangedRowNode.Remove(node.RowListIndex)
+            End If
+            If _dicTextChangedRowNode.Count = 0 Then _userActionTimer.Stop()
+        End Sub
         Private Sub _userActionTimer_Tick(sender As Object, e As EventArgs) Handles _userActionTimer.Tick
             _userActionTimer.Stop()
             OnUserActionTimeout()
@@ -223,6 +235,8 @@ Namespace UTSModule.Station
                     MsgBox("请填写有效的模块名！")
                     Return
                 End If
+                ' Rows move on add, delete and move, so the label table is read afresh.
+                ReflushLabelNames()
                 If IsExistLabelName(paramValue) Then
                     Dim labelRow As Integer = GetLabelNameGridRow(paramValue)
                     _grd.Cell(labelRow, ColNames.Label).SetFocus()
@@ -895,7 +909,7 @@ Namespace UTSModule.Station
             ' With SkipEvent set, the row is still updated; only the selection event is held back.
             If SkipEvent Then Return
             Dim evtArg As PlanNodeSelectChangedEventArgs = New PlanNodeSelectChangedEventArgs With {
-            .Node = node,
+            .Node = upNode,
             .LineNumber = rowIdx,
             .LineActionEn = node.Action
             }
@@ -1137,8 +1151,9 @@ Namespace UTSModule.Station
 
                     ' The duplicate check ignores case and covers all labels. The old text is
                     ' restored under _uploading so the restore does not re-enter this handler.
-                    ' Exits without raising RowNodeTextChanged.
+                    ' Exits without raising RowNodeTextChanged and records no undo step.
                     If (IsExistLabelName(labelName)) Then
+                        OnUserActionCancel(Node)
                         MsgBox(String.Format("标签名称[{0}]已存在于{1}行，请重新输入！",
                                        labelName, GetLabelNameGridRow(labelName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
@@ -1231,6 +1246,7 @@ Namespace UTSModule.Station
                     ' Same rule as for labels: case is ignored, and a taken name is rejected with
                     ' the old text restored.
                     If (IsExistRecordName(recordName)) Then
+                        OnUserActionCancel(Node)
                         MsgBox(String.Format("记录名称[{0}]已存在于{1}行，请重新输入！",
                                        recordName, GetRecordNameGridRow(recordName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
@@ -1723,13 +1739,13 @@ Namespace UTSModule.Station
                 Exit Sub
             End If
 
-            ' The count is taken before Clear empties the children.
-            Dim allChildCount As Integer = node.AllChildCount
-            node.Clear()
-            If (allChildCount > 0) Then
-                _grd.Tree.SelectedNode.Nodes.Clear()
+            ' Clearing is deleting the child rows, so it runs as a delete command and is undone
+            ' like one.
+            If (node.Children.Count > 0) Then
+                Dim command As New GridNodeDeleteCommand(Me, node.RowListIndex + 1, node.Children.Count, New List(Of RowNode)(node.Children))
+                CommandManager.RunCommand(command)
+                RaiseEvent PlanGridCommandChanged(Nothing, Nothing)
             End If
-            StationEditStatusMonitor.StationEditStatus = StationEditStatusMonitor.StationEditStatusEnum.Changed
         End Sub
 
 
