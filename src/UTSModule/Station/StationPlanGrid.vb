@@ -89,18 +89,6 @@ Namespace UTSModule.Station
                 _dicTextChangedRowNode(node.RowListIndex).AfterRowNode = node.Clone
             End If
         End Sub
-        ''' <summary>
-        ''' Takes back the window a refused edit opened: the row's entry goes when it has no after
-        ''' snapshot, and a window left empty records no step.
-        ''' </summary>
-        Private Sub OnUserActionCancel(node As RowNode)
-            If CommandManager.IsRuning Then Return
-            If _dicTextChangedRowNode.ContainsKey(node.RowListIndex) AndAlso
-                _dicTextChangedRowNode(node.RowListIndex).AfterRowNode Is Nothing Then
-                _dicTextChangedRowNode.Remove(node.RowListIndex)
-            End If
-            If _dicTextChangedRowNode.Count = 0 Then _userActionTimer.Stop()
-        End Sub
         Private Sub _userActionTimer_Tick(sender As Object, e As EventArgs) Handles _userActionTimer.Tick
             _userActionTimer.Stop()
             OnUserActionTimeout()
@@ -111,7 +99,11 @@ Namespace UTSModule.Station
         ''' longer written to here.
         ''' </summary>
         Private Sub OnUserActionTimeout()
-            If Not CommandManager.IsRuning Then
+            ' A refused edit leaves its row with no after snapshot, and records no step.
+            For Each key In _dicTextChangedRowNode.Where(Function(pair) pair.Value.AfterRowNode Is Nothing).Select(Function(pair) pair.Key).ToList()
+                _dicTextChangedRowNode.Remove(key)
+            Next
+            If Not CommandManager.IsRuning AndAlso _dicTextChangedRowNode.Count > 0 Then
                 CommandManager.AddUndoCommand(New GridNodeTextChangedCommand(Me, _dicTextChangedRowNode))
                 RaiseEvent PlanGridCommandChanged(Nothing, Nothing)
             End If
@@ -1153,7 +1145,6 @@ Namespace UTSModule.Station
                     ' restored under _uploading so the restore does not re-enter this handler.
                     ' Exits without raising RowNodeTextChanged and records no undo step.
                     If (IsExistLabelName(labelName)) Then
-                        OnUserActionCancel(Node)
                         MsgBox(String.Format("标签名称[{0}]已存在于{1}行，请重新输入！",
                                        labelName, GetLabelNameGridRow(labelName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
@@ -1246,7 +1237,6 @@ Namespace UTSModule.Station
                     ' Same rule as for labels: case is ignored, and a taken name is rejected with
                     ' the old text restored.
                     If (IsExistRecordName(recordName)) Then
-                        OnUserActionCancel(Node)
                         MsgBox(String.Format("记录名称[{0}]已存在于{1}行，请重新输入！",
                                        recordName, GetRecordNameGridRow(recordName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
