@@ -217,6 +217,7 @@ Public Class TesterTests
         Dim records = tester.TestResult.CustomRecord
         Assert.Equal({"then", "else", "3"}, {records("pick1"), records("pick3"), records("k")})
     End Sub
+
     <Fact>
     Public Sub BracesNameVariablesDoubledOpenBraceIsLiteralAndUnknownNamesAreEmpty()
         Dim tester = UtsTester.CreateTester()
