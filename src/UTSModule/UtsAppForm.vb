@@ -68,9 +68,11 @@ Public Class UtsAppForm
         ' first shown: the window opens on that tab and turns to the project page once it has.
         pages.SelectedIndex = 1
         Controls.Add(pages)
-        Call New FrmProject().ShowForm(pages.TabPages(0), userInfo)
+        Dim projectPage As New FrmProject
+        projectPage.ShowForm(pages.TabPages(0), userInfo)
         Dim stationPage As New FrmStationDesign
         AddHandler stationPage.Load, Sub() pages.SelectedIndex = 0
+        AddHandler stationPage.StationRelease, AddressOf projectPage.UpdateStationPacketName
         stationPage.ShowForm(pages.TabPages(1))
     End Sub
 

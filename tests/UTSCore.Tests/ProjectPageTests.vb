@@ -1,4 +1,4 @@
-Imports System.Reflection
+﻿Imports System.Reflection
 Imports System.Xml
 Imports UTS_Core.UTSModule
 Imports UTS_Core.UTSModule.DbTableModel.Customer
@@ -178,6 +178,47 @@ Public Class ProjectPageTests
             Assert.Equal($"项目站包 {stationPage.StationPacket.FileName} 发布成功!", boxes.Messages.Last())
         End Using
         Assert.StartsWith("TP_9401_9412_REV_04_", stationPage.StationPacket.FileName)
+        UtsAppForm.CreateSingleton().Hide()
+    End Sub
+
+    <Fact>
+    Public Sub PacketNameCellShowsTheStationsPacketSoAProjectReleaseKeepsIt()
+        Seed(AddressOf Remote, "uts_customer.", 9801, "Cells9801", (9811, "ST-S"))
+        Dim pages = MainPages()
+        Dim page = CType(pages.TabPages(0).Controls(0), FrmProject)
+        Dim stationPage = CType(pages.TabPages(1).Controls(0), Station.FrmStationDesign)
+        Using boxes As New ModalBoxes
+            Pick(page.TsBtnLoadProject, ProjectInfo.InitializeModeEnum.RemoteDatabaseLoad, "Cells9801")
+            PlanEditor.Click(page.GrdStations, 1, ProjectStationGrid.ColNameEnum.PacketName)
+            Assert.Equal(stationPage.StationPacket.FileName, page.GrdStations.Cell(1, 8).Text)
+            stationPage.RtxCurrentImprint.Text = "first release"
+            stationPage.TsBtnReleaseStation.PerformClick()
+            Assert.StartsWith("TP_9801_9811_REV_01_", page.GrdStations.Cell(1, 8).Text)
+            page.TsBtnReleaseProject.PerformClick()
+            Assert.Equal("Release Cells9801 Project Succes!", boxes.Messages.Last())
+        End Using
+        Assert.Equal(stationPage.StationPacket.FileName, Remote("Select PacketName From uts_customer.TBL_StationList Where ID = 9811"))
+        UtsAppForm.CreateSingleton().Hide()
+    End Sub
+
+    <Fact>
+    Public Sub StationOpenedAgainIsShownAsItStands()
+        Seed(AddressOf Remote, "uts_customer.", 9802, "Again9802", (9821, "ST-T"), (9822, "ST-S"))
+        Dim pages = MainPages()
+        Dim page = CType(pages.TabPages(0).Controls(0), FrmProject)
+        Dim stationPage = CType(pages.TabPages(1).Controls(0), Station.FrmStationDesign)
+        Using boxes As New ModalBoxes
+            Pick(page.TsBtnLoadProject, ProjectInfo.InitializeModeEnum.RemoteDatabaseLoad, "Again9802")
+            PlanEditor.Click(page.GrdStations, 1, ProjectStationGrid.ColNameEnum.PacketName)
+            Dim packet = stationPage.StationPacket
+            packet.CurrentImprint.Imprints.Add("not released")
+            PlanEditor.Click(page.GrdStations, 2, ProjectStationGrid.ColNameEnum.PacketName)
+            PlanEditor.Click(page.GrdStations, 1, ProjectStationGrid.ColNameEnum.PacketName)
+            Assert.Empty(boxes.Messages)
+            Assert.Equal("ST-T", UtsAppForm.CreateSingleton().ProcessStation.Name)
+            Assert.Same(packet, stationPage.StationPacket)
+            Assert.Contains("not released", stationPage.RtxCurrentImprint.Text)
+        End Using
         UtsAppForm.CreateSingleton().Hide()
     End Sub
 

@@ -12,6 +12,10 @@ Public Class FrmProject
     Private _userInfo As UserInfo
     Private _productTypeManager As ProductTypeManager
     ''' <summary>
+    ''' Stations whose packet was created or loaded since the project was loaded.
+    ''' </summary>
+    Private ReadOnly _openedStations As New HashSet(Of ProcessStation)
+    ''' <summary>
     ''' The form is embedded as a borderless child filling parentControl, not shown as a window.
     ''' </summary>
     Public Sub ShowForm(ByVal parentControl As Control, ByVal userInfo As UserInfo)
@@ -83,6 +87,7 @@ Public Class FrmProject
         ' _userProject is set before this call, so the edit controls are enabled here.
         EnabledSaveProject(Not (_userProject Is Nothing))
 
+        _openedStations.Clear()
         ProjectStationGrid.InitTestStationGrid(GrdStations, project)
 
     End Sub
@@ -346,17 +351,31 @@ Public Class FrmProject
                 ' when it has none yet and its released one loaded otherwise.
                 Try
                     Dim station As ProcessStation = _userProject.Station(GrdStations.Selection.FirstRow - 1)
-                    If String.IsNullOrEmpty(station.Packet.FileName) Then
+                    If _openedStations.Contains(station) Then
+                        ' Opened before since the project was loaded: its packet is shown as it
+                        ' stands, edits not yet released included, and nothing is loaded.
+                    ElseIf String.IsNullOrEmpty(station.Packet.FileName) Then
                         station.Packet.CreatePacket()
                     Else
                         station.Packet.LoadPacket()
                     End If
+                    _openedStations.Add(station)
+                    UpdateStationPacketName(station)
                     UtsAppForm.CreateSingleton().ProcessStation = station
                 Catch ex As Exception
                     MsgBox(String.Format("Load Packet Error:{0}", ex.Message))
                 End Try
         End Select
 
+    End Sub
+
+    ''' <summary>
+    ''' The station's PacketName cell shows its packet's file name, after the packet button and
+    ''' after the station page releases the packet. A station that is not the loaded project's has no row.
+    ''' </summary>
+    Public Sub UpdateStationPacketName(ByVal station As ProcessStation)
+        If _userProject Is Nothing OrElse Not _userProject.Station.Contains(station) Then Exit Sub
+        GrdStations.Cell(_userProject.Station.IndexOf(station) + 1, 8).Text = station.Packet.FileName
     End Sub
 
     ''' <summary>
