@@ -223,6 +223,29 @@ Public Class ProjectPageTests
     End Sub
 
     <Fact>
+    Public Sub ReleaseWithoutAutoIncrementTakesTheShownVersion()
+        Seed(AddressOf Remote, "uts_customer.", 9803, "Version9803", (9831, "ST-S"))
+        Dim released = NewStation(9803, 9831)
+        released.Packet.StationVersion = 1
+        released.Packet.ReleasePacket()
+        Dim pages = MainPages()
+        Dim page = CType(pages.TabPages(0).Controls(0), FrmProject)
+        Dim stationPage = CType(pages.TabPages(1).Controls(0), Station.FrmStationDesign)
+        Using boxes As New ModalBoxes
+            Pick(page.TsBtnLoadProject, ProjectInfo.InitializeModeEnum.RemoteDatabaseLoad, "Version9803")
+            PlanEditor.Click(page.GrdStations, 1, ProjectStationGrid.ColNameEnum.PacketName)
+            Assert.Equal("1", stationPage.NudStationVersion.Text)
+            stationPage.ChkAutoAugment.Checked = False
+            stationPage.RtxCurrentImprint.Text = "same version"
+            stationPage.TsBtnReleaseStation.PerformClick()
+            Assert.Equal($"项目站包 {stationPage.StationPacket.FileName} 发布成功!", boxes.Messages.Last())
+        End Using
+        Assert.Equal(1, stationPage.StationPacket.StationVersion)
+        Assert.StartsWith("TP_9803_9831_REV_01_", stationPage.StationPacket.FileName)
+        UtsAppForm.CreateSingleton().Hide()
+    End Sub
+
+    <Fact>
     Public Sub ReleasedProjectReachesTheServerWithItsPictures()
         Dim name = $"Rel{Guid.NewGuid:N}".Substring(0, 20)
         Using host As New Form, boxes As New ModalBoxes

@@ -90,7 +90,7 @@ Public Class FrmStationDesign
         TxtTestStation.Text = StationPacket.ParentProcessStation.Name
         TxtEditPwd.Text = StationPacket.EditPwd
         TxtReleasePwd.Text = StationPacket.ReleasePwd
-        NudStationVersion.Text = CStr(StationPacket.StationVersion)
+        NudStationVersion.Value = CDec(StationPacket.StationVersion)
         PicStation.Image = StationPacket.StationImage
         RtxHistoryImprint.Text = UTS_Core.UTSModule.Station.StationPacket.PacketImprintsToString(StationPacket.HistoryImprints)
         RtxCurrentImprint.Text = StationPacket.CurrentImprint.ToString
