@@ -29,6 +29,7 @@ Public Class GetRecordCommand
                 CommandReturn.ExecuteResult = False
                 CommandReturn.RecordValue = ""
                 CommandReturn.ExecuteResultTipString = String.Format("本地数据库连接失败,{0}", ex.Message)
+                Return
             End Try
 
             Try

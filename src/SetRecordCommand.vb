@@ -57,6 +57,7 @@ Public Class SetRecordCommand
                 CommandReturn.ExecuteResult = False
                 CommandReturn.RecordValue = "False"
                 CommandReturn.ExecuteResultTipString = String.Format("本地数据库连接失败,{0}", ex.Message)
+                Return CommandReturn
             End Try
             Try
                 Dim cmdset As String = String.Format("`{0}` = '{1}'", Replace(_filedName, "`", "``"), Replace(_filedValue, "'", "''"))
@@ -71,7 +72,7 @@ Public Class SetRecordCommand
             'Local    LocalCacheTable
 
             Try
-                If Not String.IsNullOrEmpty(cmdstr4LocalSave) Then DbConnector.SaveCmdStringToCacheTable(dbExecutor, cmdstr4LocalSave) : CommandReturn.ExecuteResultTipString = "本地缓存成功"
+                If Not String.IsNullOrEmpty(cmdstr4LocalSave) Then DbConnector.SaveCmdStringToCacheTable(dbExecutor, cmdstr4LocalSave) : If CommandReturn.ExecuteResult Then CommandReturn.ExecuteResultTipString = "本地缓存成功"
             Catch ex As Exception
                 CommandReturn.ExecuteResult = False
                 CommandReturn.RecordValue = "False"

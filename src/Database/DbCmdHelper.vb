@@ -141,7 +141,7 @@ Namespace Database
 
                 End If
             Next
-            tableName = $"{dbnema}`.`{tableName}"
+            tableName = $"{dbnema}{FiledPrefix}.{FiledSuffix}{tableName}"
             Return Insert(tableName, sb1.ToString, sb2.ToString)
         End Function
 
@@ -278,11 +278,11 @@ Namespace Database
         End Function
 
         Public Overridable Function DbSearchTableInfo(dbName As String, tableName As String) As String
-            Return DbSearch("", "*", "information_schema.tables", $"table_schema = {QuoteValue(dbName)} and table_name = {QuoteValue(tableName)}")
+            Return DbSearch("information_schema", "*", "tables", $"table_schema = {QuoteValue(dbName)} and table_name = {QuoteValue(tableName)}")
         End Function
 
         Public Overridable Function DbSearchTableExists(dbName As String, tableName As String) As String
-            Return DbSearch("", "count(*)", "information_schema.tables", $"table_schema = {QuoteValue(dbName)} and table_name = {QuoteValue(tableName)}")
+            Return DbSearch("information_schema", "count(*)", "tables", $"table_schema = {QuoteValue(dbName)} and table_name = {QuoteValue(tableName)}")
         End Function
 
 

@@ -187,8 +187,7 @@ Namespace Database
 
         ''' <summary>
         ''' The MissingSchemaAction set here stays on the shared adapter, so the parameterized
-        ''' overload later fills with whatever the last call to this overload left. On failure the
-        ''' message is shown and the table is returned, empty or partly filled, instead of throwing.
+        ''' overload later fills with whatever the last call to this overload left.
         ''' </summary>
         Public Function ExecuteDataTable(ByVal commandText As String, Optional ByVal withKey As Boolean = True) As DataTable
             Dim dt As New DataTable
@@ -202,14 +201,13 @@ Namespace Database
                 _dataAdapter.SelectCommand = _command
                 _dataAdapter.Fill(dt)
             Catch ex As Exception
-                MsgBox(ex.Message)
+                Throw
             End Try
             Return dt
         End Function
 
         ''' <summary>
-        ''' Unlike the overload above, this one leaves MissingSchemaAction unchanged and lets
-        ''' exceptions propagate.
+        ''' Unlike the overload above, this one leaves MissingSchemaAction unchanged.
         ''' </summary>
         Public Function ExecuteDataTable(ByVal commandText As String, ByVal commandParams As DbParameterCollection) As DataTable
             Dim dt As New DataTable

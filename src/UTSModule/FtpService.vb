@@ -91,8 +91,8 @@ Public Class FtpService
             ftpClient.DataConnectionType = FtpDataConnectionType.PASV
             ftpClient.Encoding = Encoding.UTF8
             ftpClient.Connect()
-            ' Append resumes into an existing local file instead of replacing it.
-            ftpClient.DownloadFile(loadPath, remotePath, FtpLocalExists.Append)
+            ' Replaces any existing local file.
+            ftpClient.DownloadFile(loadPath, remotePath, FtpLocalExists.Overwrite)
             ftpClient.Disconnect()
         End Using
     End Sub

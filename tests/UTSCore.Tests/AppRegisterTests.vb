@@ -66,4 +66,28 @@ Public Class AppRegisterTests
         Assert.True(alive())
         Assert.True(logged())
     End Sub
+
+    <Fact>
+    Public Sub AReplySplitInsideACharacterIsReadWhole()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Try
+            Using client As New AutsTcpClient("127.0.0.1", CType(listener.LocalEndpoint, Net.IPEndPoint).Port)
+                client.Open()
+                Using service = listener.AcceptTcpClient()
+                    Dim reply = Text.Encoding.UTF8.GetBytes("{""CmdMsg"":""测试""}" & vbCrLf)
+                    ' The first part ends inside the first character; the rest comes a moment later.
+                    service.GetStream().Write(reply, 0, 12)
+                    Dim rest = Threading.Tasks.Task.Run(Sub()
+                                                            Threading.Thread.Sleep(300)
+                                                            service.GetStream().Write(reply, 12, reply.Length - 12)
+                                                        End Sub)
+                    Assert.Equal("{""CmdMsg"":""测试""}" & vbCrLf, client.ReadJsonString(3000))
+                    rest.Wait()
+                End Using
+            End Using
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
 End Class

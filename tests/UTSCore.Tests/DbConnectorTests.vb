@@ -2,6 +2,7 @@ Imports UTS_Core.Database
 Imports UTS_Core.UTSModule
 Imports UTS_Core.UTSModule.DbConnect
 Imports UTS_Core.UTSModule.DbTableModel.Customer
+Imports UTS_Core.UTSModule.DbTableModel.Manage
 Imports UTS_Core.UTSModule.Project
 Imports UTS_Core.UTSModule.Station
 Imports UTS_Core.UTSModule.Test
@@ -183,6 +184,49 @@ Public Class DbConnectorTests
         Local("Insert into TBL_SnList (OrderID, OrderInternalID, ProductID, BarCode) Values (-1, -1, 912, 'SN-J12-1')")
         Assert.True(DbConnector.SearchBarcodeExists("SN-J12-1"))
         Assert.False(DbConnector.SearchBarcodeExists("SN-J12-NONE"))
+    End Sub
+#End Region
+
+#Region "Data part (issue 22)"
+    <Fact>
+    Public Sub ATableIsFoundInTheNamedDatabase()
+        Using db As New DbExecutor(DbExecutor.DbTypeEnum.Mysql, RemoteUp)
+            db.Open()
+            Assert.Equal(1L, db.ExecuteScalar(db.CmdHelper.DbSearchTableExists("uts_customer", SnListTable.TableName)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFailedQueryThrowsInsteadOfGivingAnEmptyTable()
+        Using boxes As New ModalBoxes
+            Assert.ThrowsAny(Of Exception)(Function() DbConnector.GetTestResult(929, 1, "SN-J22-1"))
+            Assert.Empty(boxes.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DataServiceLogTableHasTheMacColumnOfItsEnum()
+        Remote(DataServiceLogTable.CreateTableString("uts_manage"))
+        Local(DataServiceLogTable.CreateTableString("", DbExecutor.DbTypeEnum.Sqlite))
+        Remote("Insert into uts_manage.TBL_UTS_Manage_DataServiceLog (ServiceID, Mac) Values (22, '00-16-3E-00-00-22')")
+        Local("Insert into TBL_UTS_Manage_DataServiceLog (ServiceID, Mac) Values (22, '00-16-3E-00-00-22')")
+        Assert.Equal("00-16-3E-00-00-22", Remote("Select Mac From uts_manage.TBL_UTS_Manage_DataServiceLog Where ServiceID = 22"))
+        Assert.Equal("00-16-3E-00-00-22", Local("Select Mac From TBL_UTS_Manage_DataServiceLog Where ServiceID = 22"))
+    End Sub
+
+    <Fact>
+    Public Sub ColumnDefinitionsKeepTheirDefaultAndAnAutoIncrementKey()
+        Dim grade As New UTS_Core.Database.Mysql.DataParam With {.ColumnName = "Grade", .DataType = UTS_Core.Database.Mysql.DataParam.DataTypeEnum.Varchar, .DataTypeLength = 8, .DefaultValue = "A"}
+        Remote(DbCmdHelper.CreateCmdHelper(DbExecutor.DbTypeEnum.Mysql).DbCreateTable("uts_customer", "TBL_J22_Grade", $"`Name` varchar(8), {grade.ToAddColString()}"))
+        Remote("Insert into uts_customer.TBL_J22_Grade (Name) Values ('n1')")
+        Assert.Equal("A", Remote("Select Grade From uts_customer.TBL_J22_Grade Where Name = 'n1'"))
+
+        Dim id As New UTS_Core.Database.Sqlite.DataParam With {.ColumnName = "ID", .DataType = UTS_Core.Database.Sqlite.DataParam.DataTypeEnum.Integer, .IsNull = False, .IsAutoIncrement = True, .IsPrimaryKey = True}
+        Dim localGrade As New UTS_Core.Database.Sqlite.DataParam With {.ColumnName = "Grade", .DataType = UTS_Core.Database.Sqlite.DataParam.DataTypeEnum.Varchar, .DataTypeLength = 8, .DefaultValue = "A"}
+        Local(DbCmdHelper.CreateCmdHelper(DbExecutor.DbTypeEnum.Sqlite).CreateTable("TBL_J22_Grade", $"{id.ToAddColString()}, `Name` varchar(8), {localGrade.ToAddColString()}"))
+        Local("Insert into TBL_J22_Grade (Name) Values ('n1')")
+        Assert.Equal(1L, Local("Select ID From TBL_J22_Grade Where Name = 'n1'"))
+        Assert.Equal("A", Local("Select Grade From TBL_J22_Grade Where Name = 'n1'"))
     End Sub
 #End Region
 End Class

@@ -1,4 +1,6 @@
+Imports System.Reflection
 Imports UTS_Core.UTSModule
+Imports UTS_Core.UTSModule.DbTableModel.Manage
 Imports UTS_Core.UTSModule.Production
 Imports UTS_Core.UTSModule.Test.Command
 
@@ -55,5 +57,31 @@ Public Class ReferenceListTests
             Next
         Next
         Assert.Equal(33, count)
+    End Sub
+
+    <Fact>
+    Public Sub ACommandTableCreatedByTheProgramIsReadWithItsParameters()
+        ' Created in the connection's database, uts_customer, beside the one the schema file made.
+        Remote(UtsCmdListTable.CreateTableString())
+        Remote("Insert into uts_customer.TBL_UTS_Manage_UtsCmdList (CmdType, CmdName, ParamCount, ParamDesc1) Values ('System', 'Delay_mS', 1, '延时时间(ms)')")
+        Dim commands = TestCmdManager.CreateManager()
+        Try
+            commands.InitCommandHelper(Database.DbExecutor.DbTypeEnum.Mysql, RemoteUp)
+            Dim delay = commands.GetCommand("System", "Delay_mS")
+            Assert.Equal((1, "延时时间(ms)"), (delay.ParamCount, delay.Params.Single().Desc))
+        Finally
+            commands.InitCommandHelper(UtsDb.LocalDbType, UtsDb.LocalConnString)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ErrorCodesThatFailedToLoadAreLoadedAtTheNextCall()
+        ' A first call, as at the program's start.
+        GetType(ErrCodeManager).GetField("_manager", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+        Dim localDb = UtsDb.LocalConnString
+        UtsDb.LocalConnString = "Data Source=/nonexistent/uts.db3"
+        Assert.ThrowsAny(Of Exception)(Function() ErrCodeManager.CreateManager())
+        UtsDb.LocalConnString = localDb
+        Assert.Equal(Color.FromArgb(255, 128, 0), ErrCodeManager.CreateManager()("e002").Color)
     End Sub
 End Class

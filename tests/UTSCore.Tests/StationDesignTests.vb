@@ -163,6 +163,17 @@ Public Class StationDesignTests
         Assert.Equal(2, loaded.Packet.StationVersion)
     End Sub
 
+    <Fact>
+    Public Sub ADownloadReplacesAnOlderLocalCopy()
+        Dim ftp = UtsFtp.CreateObject()
+        Dim copy = $"{Files}/copy.txt"
+        IO.File.WriteAllText(copy, "second release")
+        ftp.FtpUpload("/uts-test/copy.txt", copy)
+        IO.File.WriteAllText(copy, "first")
+        ftp.FtpDownload("/uts-test/copy.txt", copy)
+        Assert.Equal("second release", IO.File.ReadAllText(copy))
+    End Sub
+
 #Region "Rules"
     <Theory>
     <InlineData("", "r", "imprint", "请输入编辑密码...")>

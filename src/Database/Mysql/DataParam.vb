@@ -97,11 +97,15 @@ Namespace Database.Mysql
                 Case Else
                     addSb.Append($" {DataType}")
             End Select
-            ' IsNull defaults to True, so columns are nullable unless cleared.
+            ' IsNull defaults to True, so columns are nullable unless cleared. A DefaultValue takes
+            ' the place of the Null default.
             If IsNull Then
-                addSb.Append(" Default Null")
+                If String.IsNullOrEmpty(DefaultValue) Then addSb.Append(" Default Null")
             Else
                 addSb.Append(" Not Null")
+            End If
+            If Not String.IsNullOrEmpty(DefaultValue) Then
+                addSb.Append($" Default '{DefaultValue.Replace("\", "\\").Replace("'", "''")}'")
             End If
             If IsPrimaryKey Then
                 addSb.Append(" PRIMARY KEY")

@@ -73,8 +73,8 @@ Namespace Database.Sqlite
         ''' 生成增加列的字符串
         ''' </summary>
         Public Function ToAddColString() As String
-            ' Output shape is `name` TYPE[(len)] [AUTOINCREMENT] Default Null|Not Null [PRIMARY
-            ' KEY]; DefaultValue, Value and IsUnique are not used here.
+            ' Output shape is `name` TYPE[(len)] Default Null|Not Null [Default 'value'] [PRIMARY
+            ' KEY [AUTOINCREMENT]]; Value and IsUnique are not used here.
             Dim addSb As New StringBuilder
             addSb.Append($"`{ColumnName}`")
             Select Case DataType
@@ -87,17 +87,22 @@ Namespace Database.Sqlite
                 Case Else
                     addSb.Append($" {DataType}")
             End Select
-            If IsAutoIncrement Then
-                addSb.Append(" AUTOINCREMENT")
-            End If
-            ' IsNull defaults to True, so a column is nullable unless this flag is cleared.
+            ' IsNull defaults to True, so a column is nullable unless this flag is cleared. A
+            ' DefaultValue takes the place of the Null default.
             If IsNull Then
-                addSb.Append(" Default Null")
+                If String.IsNullOrEmpty(DefaultValue) Then addSb.Append(" Default Null")
             Else
                 addSb.Append(" Not Null")
             End If
+            If Not String.IsNullOrEmpty(DefaultValue) Then
+                addSb.Append($" Default '{DefaultValue.Replace("'", "''")}'")
+            End If
             If IsPrimaryKey Then
                 addSb.Append(" PRIMARY KEY")
+            End If
+            ' SQLite takes AUTOINCREMENT only after PRIMARY KEY.
+            If IsAutoIncrement Then
+                addSb.Append(" AUTOINCREMENT")
             End If
             Return addSb.ToString
         End Function

@@ -1356,11 +1356,12 @@ Namespace UTSModule.DbConnect
             request.ContentType = "application/json"
             request.Method = "GET"
 
-            Dim webResponse As WebResponse = request.GetResponse()
-            Dim webStream As Stream = webResponse.GetResponseStream()
-            Dim responseReader As StreamReader = New StreamReader(webStream)
-            Dim response As String = responseReader.ReadToEnd()
-            Return response
+            Using webResponse As WebResponse = request.GetResponse()
+                Dim webStream As Stream = webResponse.GetResponseStream()
+                Dim responseReader As StreamReader = New StreamReader(webStream)
+                Dim response As String = responseReader.ReadToEnd()
+                Return response
+            End Using
         End Function
 
 

@@ -55,8 +55,9 @@ Public Class ErrCodeManager
             SyncLock InitLock
                 Threading.Thread.MemoryBarrier()
                 If _manager Is Nothing Then
-                    _manager = New ErrCodeManager()
-                    _manager.InitializeErrCode()
+                    Dim manager As New ErrCodeManager()
+                    manager.InitializeErrCode()
+                    _manager = manager
                 End If
             End SyncLock
         End If

@@ -14,8 +14,9 @@ Namespace UTSModule.Production
             If _manager Is Nothing Then
                 SyncLock InitLock
                     If _manager Is Nothing Then
-                        _manager = New ProductTypeManager()
-                        _manager.InitializeProductType()
+                        Dim manager As New ProductTypeManager()
+                        manager.InitializeProductType()
+                        _manager = manager
                     End If
                 End SyncLock
             End If

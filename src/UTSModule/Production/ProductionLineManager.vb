@@ -91,8 +91,9 @@ Public Class ProductionLinesManager
             SyncLock InitLock
                 Threading.Thread.MemoryBarrier()
                 If _manager Is Nothing Then
-                    _manager = New ProductionLinesManager()
-                    _manager.LoadProductionLines()
+                    Dim manager As New ProductionLinesManager()
+                    manager.LoadProductionLines()
+                    _manager = manager
                 End If
             End SyncLock
         End If

@@ -16,8 +16,9 @@ Namespace UTSModule.Production
             If (_manager Is Nothing) Then
                 SyncLock InitLock
                     If (_manager Is Nothing) Then
-                        _manager = New TestCmdManager()
-                        _manager.InitCommandHelper(UtsDb.LocalDbType, UtsDb.LocalConnString)
+                        Dim manager As New TestCmdManager()
+                        manager.InitCommandHelper(UtsDb.LocalDbType, UtsDb.LocalConnString)
+                        _manager = manager
                     End If
                 End SyncLock
             End If
@@ -140,8 +141,9 @@ Namespace UTSModule.Production
             If _manager Is Nothing Then
                 SyncLock InitLock
                     If _manager Is Nothing Then
-                        _manager = New PlanColManager()
-                        _manager.InitializePlanCol()
+                        Dim manager As New PlanColManager()
+                        manager.InitializePlanCol()
+                        _manager = manager
                     End If
                 End SyncLock
             End If

@@ -50,13 +50,17 @@ Namespace UTSModule.Service
         ''' </summary>
         Public Function ReadJsonString(Optional timeout As Integer = 1000) As String
             Dim jsonString As New StringBuilder
+            ' The decoder keeps a character split across two reads until its last bytes arrive.
+            Dim decoder As Decoder = Encoding.UTF8.GetDecoder()
             Dim timeStart As Date = Now
             Do While (Now - timeStart).TotalMilliseconds < timeout
                 If _tcpClient.Available > 0 Then
                     Dim total = _tcpClient.Available
                     Dim msg(total - 1) As Byte
-                    _tcpClient.GetStream().Read(msg, 0, total)
-                    jsonString.Append(Encoding.UTF8.GetString(msg))
+                    Dim count = _tcpClient.GetStream().Read(msg, 0, total)
+                    Dim chars(decoder.GetCharCount(msg, 0, count) - 1) As Char
+                    decoder.GetChars(msg, 0, count, chars, 0)
+                    jsonString.Append(chars)
                     If jsonString.ToString.EndsWith(vbCrLf) Then Exit Do
                 End If
             Loop

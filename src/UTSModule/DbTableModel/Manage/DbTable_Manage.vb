@@ -225,6 +225,7 @@ Namespace UTSModule.DbTableModel.Manage
                 ' read by name.
                 command.Append($"`{ColNames.PrivateIp.ToString()}` varchar(64) DEFAULT NULL ,")
                 command.Append($"`{ColNames.PublicIp.ToString()}` varchar(64) DEFAULT NULL ,")
+                command.Append($"`{ColNames.Mac.ToString()}` varchar(64) DEFAULT NULL ,")
                 command.Append($"`{ColNames.DateTime.ToString()}` DateTime DEFAULT NULL ,")
                 command.Append($"`{ColNames.LogType.ToString()}` varchar(32) DEFAULT NULL ,")
                 ' The last SQLite column has no trailing comma because no table constraint follows
@@ -243,6 +244,7 @@ Namespace UTSModule.DbTableModel.Manage
                 command.Append($"`{ColNames.VendorName.ToString()}` varchar(254) DEFAULT NULL ,")
                 command.Append($"`{ColNames.PrivateIp.ToString()}` varchar(64) DEFAULT NULL ,")
                 command.Append($"`{ColNames.PublicIp.ToString()}` varchar(64) DEFAULT NULL ,")
+                command.Append($"`{ColNames.Mac.ToString()}` varchar(64) DEFAULT NULL ,")
                 command.Append($"`{ColNames.DateTime.ToString()}` DateTime DEFAULT NULL ,")
                 command.Append($"`{ColNames.LogType.ToString()}` varchar(32) DEFAULT NULL ,")
                 ' The trailing comma is needed here because the PRIMARY KEY clause follows.

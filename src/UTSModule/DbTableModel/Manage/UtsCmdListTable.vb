@@ -65,6 +65,8 @@ Public Class UtsCmdListTable
         result.Append($"`{ColNamesEnum.CmdType}` varchar(254) NOT NULL,")
         result.Append($"`{ColNamesEnum.CmdName}` varchar(254) NOT NULL,")
         result.Append($"`{ColNamesEnum.CmdDesc}` varchar(254) DEFAULT NULL,")
+        result.Append($"`{ColNamesEnum.UpdateTime}` datetime NOT NULL DEFAULT CURRENT_TIMESTAMP,")
+        result.Append($"`{ColNamesEnum.ParamCount}` int(11) NOT NULL DEFAULT 0,")
         result.Append($"`{ColNamesEnum.ParamDesc1}` varchar(254) DEFAULT NULL,")
         result.Append($"`{ColNamesEnum.ParamType1}` varchar(254) DEFAULT NULL,")
         result.Append($"`{ColNamesEnum.ParamLower1}` varchar(254) DEFAULT NULL,")
