@@ -56,9 +56,12 @@ Public Module CommandManager
         ' IsRuning is true only during these replays, never during RunCommand.
         _isRunning = True
         Dim cmd As ICommand = UndoCommands.Pop()
-        cmd.Undo()
-        RedoCommands.Push(cmd)
-        _isRunning = False
+        Try
+            cmd.Undo()
+            RedoCommands.Push(cmd)
+        Finally
+            _isRunning = False
+        End Try
     End Sub
 
     Public Sub Redo()
@@ -66,8 +69,11 @@ Public Module CommandManager
 
         _isRunning = True
         Dim cmd As ICommand = RedoCommands.Pop()
-        cmd.Redo()
-        UndoCommands.Push(cmd)
-        _isRunning = False
+        Try
+            cmd.Redo()
+            UndoCommands.Push(cmd)
+        Finally
+            _isRunning = False
+        End Try
     End Sub
 End Module

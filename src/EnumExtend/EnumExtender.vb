@@ -4,7 +4,7 @@ Imports System.Reflection
 Namespace EnumExtend
     ''' <summary>
     ''' A value with no single named member, such as combined flags or an undefined number, makes
-    ''' GetField return Nothing, so GetEnumDescription throws.
+    ''' GetField return Nothing, so GetEnumDescription gives the value's own text.
     ''' </summary>
     Public Class EnumExtender
         ''' <summary>
@@ -18,6 +18,7 @@ Namespace EnumExtend
 
             ' 反射出每个字段信息
             Dim field As FieldInfo = enumType.GetField(enumValue.ToString())
+            If field Is Nothing Then Return enumValue.ToString()
 
             ' 获取当前枚举值的描述
             Dim attributes As DescriptionAttribute() = DirectCast(field.GetCustomAttributes(GetType(DescriptionAttribute), False), DescriptionAttribute())

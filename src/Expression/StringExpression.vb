@@ -39,6 +39,7 @@ Public Class StringExpression
 				temp = temp & expressionString(i)
 				Continue For
 			End If
+			If i + 1 >= expressionString.Length Then Return ""
 			ch = expressionString(i + con + 1)
 			Do While IsNumeric(ch)
 				con += 1

@@ -26,7 +26,7 @@ Public Class ImageProcessor
 			Return New Byte() {}
 		End If
 		img.Save(ms, Imaging.ImageFormat.Jpeg)
-		Return ms.GetBuffer
+		Return ms.ToArray
 	End Function
 
 	Public Shared Function ImageToBytes(img As Image, format As Imaging.ImageFormat) As Byte()
@@ -35,7 +35,7 @@ Public Class ImageProcessor
 			Return New Byte() {}
 		End If
 		img.Save(ms, format)
-		Return ms.GetBuffer
+		Return ms.ToArray
 	End Function
 
 	Public Shared Function BytesToImage(bytes As Byte()) As Image
@@ -55,7 +55,7 @@ Public Class ImageProcessor
 		End If
 		Using ms As New IO.MemoryStream
 			img.Save(ms, Imaging.ImageFormat.Png)
-			Dim bytes = ms.GetBuffer
+			Dim bytes = ms.ToArray
 			Return Convert.ToBase64String(bytes)
 		End Using
 	End Function
@@ -66,7 +66,7 @@ Public Class ImageProcessor
 		End If
 		Using ms As New IO.MemoryStream
 			img.Save(ms, format)
-			Dim bytes = ms.GetBuffer
+			Dim bytes = ms.ToArray
 			Return Convert.ToBase64String(bytes)
 		End Using
 	End Function
@@ -75,9 +75,7 @@ Public Class ImageProcessor
 		If String.IsNullOrEmpty(imgString) Then
 			Return Nothing
 		End If
-		Using ms As New IO.MemoryStream(Convert.FromBase64String(imgString))
-			Return Image.FromStream(ms, True)
-		End Using
+		Return Image.FromStream(New IO.MemoryStream(Convert.FromBase64String(imgString)), True)
 	End Function
 
 	Public Shared Function CompressImageWithSize(bitmap As Image, Optional maxWidth As Integer = 120,
@@ -170,6 +168,7 @@ Public Class ImageProcessor
 			g.CopyFromScreen(leftTop, leftTop, rightBottom)
 			img.Save(path, Imaging.ImageFormat.Jpeg)
 		End Using
+		img.Dispose()
 	End Sub
 End Class
 End Namespace
