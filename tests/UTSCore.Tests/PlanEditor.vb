@@ -134,6 +134,7 @@ Public Class PlanEditor
         Dim rows As Object()() = {
             New Object() {"cmd", "System", "Call", 3, "ModuleName", "String", "", "", "", "LocalVariable", "String", "", "", "", "Value", "String", "", "", ""},
             New Object() {"cmd", "ComPort", "Open_CommPort", 3, "PortName", "String", "", "", "COM1", "PortParam", "String", "", "", "9600,N,8,1", "ReceiveTimeout", "Integer", "0", "60000", "1000"},
+            New Object() {"cmd", "System", "Stop", 0, "", "", "", "", "", "", "", "", "", "", "", "", "", "", ""},
             New Object() {"err", "E01", "Timeout", "FF8000"},
             New Object() {"err", "E02", "No reply", "FF0000"},
             New Object() {"tip", "ColName", "String", "Row name"},

@@ -277,6 +277,21 @@ Public Class ProjectPageTests
     End Sub
 
     <Fact>
+    Public Sub ReleasedProjectWithNoPictureReachesTheServerWithItsStations()
+        Dim name = $"Bare{Guid.NewGuid:N}".Substring(0, 20)
+        Using host As New Form, boxes As New ModalBoxes
+            Dim page = ShowPage(host)
+            NewProject(page, name)
+            page.CboProjectType.SelectedIndex = 0
+            AddStation(page, "FT", "Assem", "final", "Auto", "", "")
+            page.TsBtnReleaseProject.PerformClick()
+            Assert.Equal($"Release {name} Project Succes!", boxes.Messages.Last())
+        End Using
+        Dim id = CInt(Remote($"Select ID From uts_customer.TBL_Project Where ProjectName = '{name}'"))
+        Assert.Equal("FT", Remote($"Select StationName From uts_customer.TBL_StationList Where ProjectID = {id}"))
+    End Sub
+
+    <Fact>
     Public Sub DeletedProjectIsKeptOnTheServerMarkedInvalid()
         Seed(AddressOf Remote, "uts_customer.", 9501, "Del9501", (9511, "FT"))
         Using host As New Form, boxes As New ModalBoxes

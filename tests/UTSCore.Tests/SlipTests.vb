@@ -145,6 +145,12 @@ Public Class SlipTests
                 Assert.Equal({"first line", "second line"}, reloaded.Packet.HistoryImprints(0).Imprints)
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AnImprintEndingInALineBreakComesBackAsItWasTyped()
+        Dim typed = "first line" & vbCrLf & "second line" & vbCrLf
+        Assert.Equal(typed, New StationPacketImprint(typed).ToString())
+    End Sub
 #End Region
 
 #Region "Test commands"

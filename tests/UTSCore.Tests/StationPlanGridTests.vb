@@ -151,6 +151,19 @@ Public Class StationPlanGridTests
     End Sub
 
     <Fact>
+    Public Sub ARowSetInPlaceOfAnotherTakesItsPlaceInThePlan()
+        Dim plan = NumberedPlan(extraMainRows:=1)
+        Dim main = CType(plan.RowNodes(2), RowNode)
+        Dim probe As New RowNode With {.Description = "probe"}
+        main.RowNodes(0) = probe
+        Assert.Same(main, probe.ParentNode)
+        Using editor As New PlanEditor(plan)
+            Assert.Equal({"1:probe", "1:r6", "0:r7"}, editor.PlanRows().Skip(4).Take(3))
+            Assert.Equal(editor.PlanRows(), editor.GridRows())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TextEditsWithinAPauseUndoAsOneStep()
         Using editor As New PlanEditor(NumberedPlan())
             Dim cell = editor.PlanGrid.Cell(5, Col.Description)
@@ -265,6 +278,56 @@ Public Class StationPlanGridTests
             Assert.Equal(("6", "r6"), (panel.Cell(RowNodeGrid.RowNames.LineNumber, 2).Text, panel.Cell(RowNodeGrid.RowNames.Description, 2).Text))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PanelFollowsTheSelectionAfterTheCommandIsCleared()
+        Using editor As New PlanEditor(NumberedPlan())
+            Dim panel = editor.RowGrid
+            PlanEditor.Click(editor.PlanGrid, 5, Col.Description)
+            panel.Cell(RowNodeGrid.RowNames.CommandType, 2).Text = "ComPort"
+            panel.Cell(RowNodeGrid.RowNames.Command, 2).Text = "Open_CommPort"
+            panel.Cell(RowNodeGrid.RowNames.Command, 2).Text = ""
+            Assert.Equal("", editor.PlanGrid.Cell(5, Col.Command).Text)
+            PlanEditor.Click(editor.PlanGrid, 6, Col.Description)
+            Assert.Equal(("6", "r6"), (panel.Cell(RowNodeGrid.RowNames.LineNumber, 2).Text, panel.Cell(RowNodeGrid.RowNames.Description, 2).Text))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnErrorCodePickedInThePanelIsStoredAsTheCodeAlone()
+        Using editor As New PlanEditor(NumberedPlan())
+            PlanEditor.Click(editor.PlanGrid, 5, Col.Description)
+            PlanEditor.Choose(editor.RowGrid, RowNodeGrid.RowNames.ErrorCode, 2, "E01:Timeout")
+            Assert.Equal(("E01", "Timeout"), (editor.Plan.RowList(5).ErrorCode, editor.Plan.RowList(5).ErrorMessage))
+            Assert.Equal("E01", editor.PlanGrid.Cell(5, Col.ErrorCode).Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PanelTipsFollowTheSelectionAfterAParameterRowIsGone()
+        Using editor As New PlanEditor(NumberedPlan())
+            Dim panel = editor.RowGrid
+            editor.PlanGrid.Cell(5, Col.CommandType).Text = "ComPort"
+            editor.PlanGrid.Cell(5, Col.Command).Text = "Open_CommPort"
+            PlanEditor.Click(editor.PlanGrid, 5, Col.Description)
+            PlanEditor.Click(panel, RowNodeGrid.RowNames.Parameters + 2, 2)
+            PlanEditor.Click(editor.PlanGrid, 6, Col.Description)
+            PlanEditor.Click(panel, RowNodeGrid.RowNames.Label, 2)
+            Assert.True(panel.Cell(RowNodeGrid.RowNames.Label, 1).FontBold)
+            Assert.Contains("Module label, unique in the plan", editor.Tips.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ParametersRowOfACommandWithNoParametersShowsItsName()
+        Using editor As New PlanEditor(NumberedPlan())
+            editor.PlanGrid.Cell(5, Col.CommandType).Text = "System"
+            editor.PlanGrid.Cell(5, Col.Command).Text = "Stop"
+            PlanEditor.Click(editor.PlanGrid, 5, Col.Description)
+            PlanEditor.Click(editor.RowGrid, RowNodeGrid.RowNames.Parameters, 2)
+            Assert.Contains("Parameters", editor.Tips.Text)
+        End Using
+    End Sub
     <Fact>
     Public Sub ModuleLabelsAndRecordNamesAreUniqueIgnoringCase()
         Using editor As New PlanEditor(), boxes As New ModalBoxes
@@ -302,6 +365,18 @@ Public Class StationPlanGridTests
             PlanEditor.Click(editor.PlanGrid, 4, Col.Action)
             Assert.Equal("1", editor.PlanGrid.Cell(4, Col.Action).Text)
             Assert.True(editor.Plan.RowList(4).Action)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFixedModuleAfterAStepIsNotIndented()
+        Dim plan = NumberedPlan()
+        CType(plan.RowNodes(2), RowNode).AddNode(New RowNode With {.RowType = RowNode.RowTypeEnum.FixedModule, .Description = "fixed"})
+        Using editor As New PlanEditor(plan), boxes As New ModalBoxes
+            Dim start = editor.PlanRows()
+            editor.Editor.NodeMoveRight(6, 1)
+            Assert.Equal({"当前选择节点不允许修改级别"}, boxes.Messages)
+            Assert.Equal(start, editor.PlanRows())
         End Using
     End Sub
 

@@ -916,7 +916,8 @@ Namespace UTSModule.Project
                 UpdateProjectTable(db, dbName, project)
             Else
                 InsertProjectTable(db, dbName, project)
-                SaveProjectImage(project)
+                ' A project with no picture has no image to save.
+                If project.MasterImage IsNot Nothing Then SaveProjectImage(project)
                 ' The row ID is assigned by the database on insert, so it is read back by name.
                 ' Stations saved later use this Index as their ProjectID and in their log table
                 ' names, so it must be set before any station is written.

@@ -38,7 +38,7 @@ Namespace UTSModule.Station
             pNode.NextNode = Nothing
             AddNodeUpdateRowList(_owner, pNode)
             AddNodeUpdateRowListIndex(pNode)
-            Return _owner.Children.Count
+            Return pNode.RowIndex
         End Function
 
         Public Sub Insert(index As Integer, value As Object) Implements IList.Insert
@@ -130,7 +130,9 @@ Namespace UTSModule.Station
             End Get
 
             Set(value As Object)
-                _owner.Children(index) = CType(value, RowNode)
+                ' The old row leaves and the new one takes its place, so the tree stays in step.
+                RemoveAt(index)
+                Insert(index, value)
             End Set
         End Property
 
@@ -154,7 +156,7 @@ Namespace UTSModule.Station
 
         Public ReadOnly Property SyncRoot As Object Implements ICollection.SyncRoot
             Get
-                Return False
+                Return CType(_owner.Children, ICollection).SyncRoot
             End Get
         End Property
 

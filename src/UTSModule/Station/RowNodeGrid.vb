@@ -236,19 +236,18 @@ Public Class RowNodeGrid
                 Case 15
                     Dim cmdName As String = _grd.Cell(15, 2).Text
                     ' A different command rebuilds Parameters from the command definition, one
-                    ' cloned entry per defined parameter. Action follows whether a command name is
-                    ' set.
+                    ' cloned entry per defined parameter; a command with no definition gets none.
+                    ' Action follows whether a command name is set.
                     If Not String.Compare(Me.ActiveRowNode.Command, cmdName) = 0 Then
                         Me.ActiveRowNode.Command = cmdName
                         Me.ActiveRowNode.Parameters.Clear()
                         Me.ActiveRowNode.Action = Not String.IsNullOrWhiteSpace(Me.ActiveRowNode.Command)
                         Dim cmd = Me._testCmdManager.GetCommand(Me.ActiveRowNode.CommandType, Me.ActiveRowNode.Command)
-                        If cmd Is Nothing Then
-                            Exit Sub
+                        If cmd IsNot Nothing Then
+                            For Each param In cmd.Params
+                                Me.ActiveRowNode.Parameters.Add(param.Clone())
+                            Next
                         End If
-                        For Each param In cmd.Params
-                            Me.ActiveRowNode.Parameters.Add(param.Clone())
-                        Next
                         CommandChanged(Me.ActiveRowNode)
                     End If
                     Me.ActiveRowNode.Command = txt
@@ -268,7 +267,7 @@ Public Class RowNodeGrid
                         Me.ErrCodeChanged(Me.ActiveRowNode)
                     End If
 
-                    Me.ActiveRowNode.ErrorCode = txt
+                    Me.ActiveRowNode.ErrorCode = errCode
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.ErrorCode
                 Case 13
                     Me.ActiveRowNode.ErrorMessage = txt
@@ -412,9 +411,8 @@ Public Class RowNodeGrid
     End Sub
 
     Private Sub UpdatePlanColNameTip(colName As String)
-        ' Only a positive index shows a tip, so the entry at position 0 and unknown names both
-        ' leave the previous tip text in place.
-        If Me._planColManager.IndexOf(colName) > 0 Then
+        ' Only a known name shows a tip; an unknown one leaves the previous tip text in place.
+        If Me._planColManager.IndexOf(colName) >= 0 Then
             Dim cellDef = Me._planColManager(colName)
             Me.RtxColTip.SuspendLayout()
             Me.RtxColTip.Clear()
@@ -445,12 +443,13 @@ Public Class RowNodeGrid
     End Sub
 
     ''' <summary>
-    ''' paramIndex must lie within the command's Params; it comes from the grid row minus 16.
+    ''' paramIndex comes from the grid row minus 16. Past the command's Params, as on the
+    ''' placeholder row of a command with none, only the row name is shown.
     ''' </summary>
     Private Sub UpdateCommandTip(colName As String, commandType As String, commandName As String, paramIndex As Integer)
 
         Dim cellDef = Me._testCmdManager.GetCommand(commandType, commandName)
-        If cellDef IsNot Nothing Then
+        If cellDef IsNot Nothing AndAlso paramIndex < cellDef.Params.Count Then
             Me.RtxColTip.SuspendLayout()
             Me.RtxColTip.Clear()
             Me.RtxColTip.AppendText(
@@ -521,13 +520,12 @@ Public Class RowNodeGrid
 
     Private Sub SingleRowSelChange(row As Integer)
         If _lastSingleRowSelRow = row Then Exit Sub
-        ' The remembered row may lie past the end after the row count shrank on a command or node
-        ' change. Addressing it would reach a row that no longer exists.
-        If _lastSingleRowSelRow >= _grd.Rows Then Exit Sub
 
 
         '光标加粗
-        _grd.Cell(_lastSingleRowSelRow, 1).FontBold = False
+        ' The remembered row may lie past the end after the row count shrank on a command or node
+        ' change. It no longer exists, so only the new row is bolded.
+        If _lastSingleRowSelRow < _grd.Rows Then _grd.Cell(_lastSingleRowSelRow, 1).FontBold = False
         _grd.Cell(row, 1).FontBold = True
 
         UpdateSingleRowTip(row)

@@ -21,10 +21,12 @@ Public Class StationPacketImprint
     Public Overrides Function ToString() As String
         Dim value As New StringBuilder
 
-        ' Every entry, including the last, gets a trailing CRLF.
+        ' Entries are joined by CRLF: the one after the last is dropped, so the text they were
+        ' split from comes back as it was.
         For Each Imprint In Imprints
             value.Append(String.Format("{0}{1}", Imprint, vbCrLf))
         Next
+        If value.Length > 0 Then value.Length -= vbCrLf.Length
 
         Return value.ToString()
     End Function

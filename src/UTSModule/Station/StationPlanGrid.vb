@@ -378,7 +378,7 @@ Namespace UTSModule.Station
 
             ' Columns 3 to 18 are Result through ErrorMessage, so the Step, Pause and Action
             ' columns keep their colors.
-            If (_grd.ActiveCell.Row > 0) Then
+            If (_grd.ActiveCell IsNot Nothing AndAlso _grd.ActiveCell.Row > 0) Then
                 leaveRow = _grd.ActiveCell.Row
                 ' Only the active cell's color is saved. Grid_MouseEnter paints it back over
                 ' columns 3 to 18 of that row.
@@ -1141,10 +1141,10 @@ Namespace UTSModule.Station
                 Case ColNames.Label
                     Dim labelName As String = _grd.Cell(e.Row, e.Col).Text
 
-                    ' The duplicate check ignores case and covers all labels. The old text is
-                    ' restored under _uploading so the restore does not re-enter this handler.
-                    ' Exits without raising RowNodeTextChanged and records no undo step.
-                    If (IsExistLabelName(labelName)) Then
+                    ' The duplicate check ignores case and covers all labels but the row's own. The
+                    ' old text is restored under _uploading so the restore does not re-enter this
+                    ' handler. Exits without raising RowNodeTextChanged and records no undo step.
+                    If (IsExistLabelName(labelName)) AndAlso String.Compare(labelName, Node.Label, True) <> 0 Then
                         MsgBox(String.Format("标签名称[{0}]已存在于{1}行，请重新输入！",
                                        labelName, GetLabelNameGridRow(labelName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
@@ -1236,7 +1236,7 @@ Namespace UTSModule.Station
 
                     ' Same rule as for labels: case is ignored, and a taken name is rejected with
                     ' the old text restored.
-                    If (IsExistRecordName(recordName)) Then
+                    If (IsExistRecordName(recordName)) AndAlso String.Compare(recordName, Node.RecordName, True) <> 0 Then
                         MsgBox(String.Format("记录名称[{0}]已存在于{1}行，请重新输入！",
                                        recordName, GetRecordNameGridRow(recordName)), MsgBoxStyle.Critical, "提示")
                         _uploading = True
@@ -2070,7 +2070,7 @@ Namespace UTSModule.Station
             If node.PrevNode Is Nothing Then
                 Exit Sub
             End If
-            For i As Integer = 2 To moveRows
+            For i As Integer = 1 To moveRows
                 Dim nextNode As RowNode = _headNode.RowList(startMoveRow - NodeStartRow + i)
                 If node.RowLever <> nextNode.RowLever Then
                     MsgBox("请选择同一级别节点再尝试此操作")
