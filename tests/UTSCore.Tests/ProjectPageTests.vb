@@ -228,6 +228,8 @@ Public Class ProjectPageTests
         Dim released = NewStation(9803, 9831)
         released.Packet.StationVersion = 1
         released.Packet.ReleasePacket()
+        ' The name holds the release time to the second, so the second release comes a second later.
+        Threading.Thread.Sleep(1000)
         Dim pages = MainPages()
         Dim page = CType(pages.TabPages(0).Controls(0), FrmProject)
         Dim stationPage = CType(pages.TabPages(1).Controls(0), Station.FrmStationDesign)
