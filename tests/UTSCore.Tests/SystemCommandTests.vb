@@ -85,7 +85,7 @@ Public Class SystemCommandTests
         Assert.True(echo.ExecuteResult)
         Assert.Equal("hello uts", echo.RecordValue.TrimEnd())
         Assert.False(Run("Process", "Proc_Execute", "/echo", "hello", "5000", "0", "uts").ExecuteResult)
-        Dim slow = Run("Process", "Proc_Execute", "/sh", "-c ""exec >&-; exec sleep 5""", "300", "0", "")
+        Dim slow = Run("Process", "Proc_Execute", "/sh", "-c ""exec sleep 5""", "300", "0", "")
         Assert.False(slow.ExecuteResult)
         Assert.Contains("进程超时退出", slow.ExecuteResultTipString)
     End Sub

@@ -42,15 +42,16 @@ Public Class ProcessCommandManager
             ' The id is read now because the Process object no longer gives access to it after
             ' Close. The kill below looks the process up by this id.
             Dim pId As Integer = p.Id
+            Dim reading As Task(Of String)
             Select Case sr
                 Case 0
-                    ' ReadToEnd returns only when the process closes the stream, so the timeout
-                    ' starts counting after the output has been read in full.
-                    result = p.StandardOutput.ReadToEnd()
+                    ' The stream is read in the background, so the timeout below counts while the
+                    ' process still holds its output open.
+                    reading = p.StandardOutput.ReadToEndAsync()
                 Case 1
-                    result = p.StandardError.ReadToEnd()
+                    reading = p.StandardError.ReadToEndAsync()
                 Case Else
-                    result = p.StandardOutput.ReadToEnd()
+                    reading = p.StandardOutput.ReadToEndAsync()
             End Select
             ' A timeout of 0 waits without limit. Any other value is in milliseconds.
             If timeout = 0 Then
@@ -77,6 +78,7 @@ Public Class ProcessCommandManager
                 End If
             End If
 
+            result = reading.Result
             p.Close()
             If String.IsNullOrEmpty(destStr) Then
                 Return True '命令已执行完成,返回空或成功时不检测结果
@@ -85,8 +87,9 @@ Public Class ProcessCommandManager
                 Return result.Contains(destStr)
             End If
         Catch ex As Win32Exception
-            ' Only these two codes add a hint. Any other Win32 error leaves result unchanged and
+            ' Only these two codes add a hint. Any other Win32 error gives its message alone and
             ' falls through to return False.
+            result = ex.Message
             If ex.NativeErrorCode = ERROR_FILE_NOT_FOUND Then
                 result = ex.Message & ",检查文件路径."
             End If
