@@ -36,6 +36,7 @@ Public Class SerialTests
             Dim text = Run("UtsComPort", "UTS_WR_Text_String", "01", "NAME", "abc", "1000", "ABC", "", "2,5", "3")
             Assert.True(text.ExecuteResult)
             Assert.Equal("abc", text.RecordValue)
+            Assert.True(Run("UtsComPort", "UTS_WR_Text_String", "01", "NAME", "abc", "1000", "ABC", "", "2,5").ExecuteResult)
             Assert.False(Run("UtsComPort", "UTS_WR_Text_String", "01", "NAME", "abc", "1000", "XYZ", "QRS").ExecuteResult)
             Dim number = Run("UtsComPort", "UTS_WR_Text_Integer", "01", "ADC", "5:7", "1000", "0:0", "10:10")
             Assert.True(number.ExecuteResult)

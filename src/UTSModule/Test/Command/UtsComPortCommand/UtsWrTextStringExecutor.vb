@@ -28,9 +28,11 @@ Namespace UTSModule.Test.Command.UtsComPortCommand
             CommandReturn.UpperLimit = TestCommand.Parameter(5)
 
             ' Parameter 6 is the length range written as "min,max", and parameter 7 is the
-            ' per-character mode. Without them, both stay empty.
+            ' per-character mode. Each one not given stays empty.
             If TestCommand.Parameter.Count > 6 Then
                 stringLen_Limit = Trim(TestCommand.Parameter(6))
+            End If
+            If TestCommand.Parameter.Count > 7 Then
                 Char_VerfiyMode = Trim(TestCommand.Parameter(7))
             End If
 
