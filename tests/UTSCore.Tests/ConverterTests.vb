@@ -14,6 +14,7 @@ Public Class ConverterTests
         Assert.Equal("cde", Run("Converter", "SubString", "abcdef", "2", "3").RecordValue)
 
         Assert.Equal("001-022-333", Run("Converter", "FormatString", "1.22.333", "1", ".", "", "1", "", "-", "").RecordValue)
+        Assert.Equal("0001-0022-0333", Run("Converter", "FormatString", "1.22.333", "1", ".", "", "1", "0000", "-", "").RecordValue)
         Assert.Equal("b", Run("Converter", "FormatString", "a, b ,c", "2", ",", "1", "2", "", "", "").RecordValue)
         Assert.Equal("TRUE", Run("Converter", "FormatString", "12ab", "3", "1", "2", "8", "2", "", "").RecordValue)
         Assert.False(Run("Converter", "FormatString", "12xy", "3", "1", "2", "8", "2", "", "").ExecuteResult)

@@ -269,7 +269,8 @@ Namespace UTSModule.Test.Command.ConverterCommand
                     ' first element and nothing is output.
                     Select Case Val(strElement_Convet_Mode)
                         Case 1  'ElementConvetModeEnum.ElementConvetModeEnum_FixedLenght_Front_Fill_Zero
-                            strOutputStringAry(idx) = Format$(Val(strOperatorStringAry(idx)), "000").ToString
+                            ' An empty length format pads to three digits.
+                            strOutputStringAry(idx) = Format$(Val(strOperatorStringAry(idx)), If(String.IsNullOrEmpty(strLength_Format), "000", strLength_Format)).ToString
                         Case Else
                             strOutputString = ""
                             strErrMsg = "Element_Convet_Mode 参数不正确"
