@@ -10,11 +10,15 @@ Public Class CloseAllComportExecutor
     End Sub
 
     Public Overrides Function Execute() As TestCommandReturn
-        ' Stops at the first port whose Close throws, so later ports stay open and the tip names
+        ' Stops at the first port that fails to close, so later ports stay open and the tip names
         ' only that failure.
         For Each Port In _portList
             Try
-                Port.Close()
+                If Not Port.Close() Then
+                    CommandReturn.ExecuteResultTipString = String.Format("串口关闭失败：{0}", Port.PortName)
+                    CommandReturn.ExecuteResult = False
+                    Return CommandReturn
+                End If
             Catch ex As Exception
                 CommandReturn.ExecuteResultTipString = String.Format("串口关闭失败：{0}", ex.Message)
                 CommandReturn.ExecuteResult = False

@@ -14,7 +14,11 @@ Public Class CloseComPortExecutor
         ' An unknown port name is not an error: nothing is closed and the step still reports
         ' success.
         If ComPortCommandManager.FindComPort(_portName, _comPort) Then
-            _comPort.Close()
+            If Not _comPort.Close() Then
+                CommandReturn.ExecuteResultTipString = "串口关闭失败"
+                CommandReturn.ExecuteResult = False
+                Return CommandReturn
+            End If
         End If
 
         CommandReturn.ExecuteResultTipString = "串口关闭成功"

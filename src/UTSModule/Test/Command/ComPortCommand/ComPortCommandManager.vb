@@ -48,10 +48,15 @@ Namespace UTSModule.Test.Command.ComPortCommand
         ''' <param name="port"></param>
         ''' <returns></returns>
         Friend Shared Function FindComPort(portName As String, ByRef port As ComPort) As Boolean
-            ' The first port in list order that matches by name or alias wins. An earlier port's
-            ' alias therefore beats a later port's name.
+            ' Names are matched over the whole list first, then aliases, each in list order.
             For Each item In PortList
-                If item.NameEqual(portName) OrElse item.AliasEqual(portName) Then
+                If item.NameEqual(portName) Then
+                    port = item
+                    Return True
+                End If
+            Next
+            For Each item In PortList
+                If item.AliasEqual(portName) Then
                     port = item
                     Return True
                 End If

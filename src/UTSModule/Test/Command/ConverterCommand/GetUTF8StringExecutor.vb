@@ -50,7 +50,7 @@ Public Class GetUTF8StringExecutor
         Else
             ' Zero bytes are removed after decoding, so "41 00 00" with length 3 gives "A".
             CommandReturn.RecordValue = Encoding.UTF8.GetString(byteAy, _startIndex, _length).Replace(Chr(0), "")
-            CommandReturn.ExecuteResultTipString = "获取的字符串结果为：" & _hexString
+            CommandReturn.ExecuteResultTipString = "获取的字符串结果为：" & CommandReturn.RecordValue
             CommandReturn.ExecuteResult = True
         End If
         Return CommandReturn
