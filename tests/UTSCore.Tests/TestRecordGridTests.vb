@@ -32,4 +32,12 @@ Public Class TestRecordGridTests
         view.ShowRecordRows()
         Assert.False(grid.Row(2).Visible)
     End Sub
+
+    <Fact>
+    Public Sub APlanWithoutCustomModulesKeepsNoneOfThePreviousPlans()
+        Dim view As New TestRecordGrid With {.Grid = New FlexCell.Grid, .StationPlan = Plan(LoadStation("Control.xml"))}
+        Assert.NotNull(view.GetModule("Add"))
+        view.StationPlan = Plan(LoadStation("FullTest.xml"))
+        Assert.Null(view.GetModule("Add"))
+    End Sub
 End Class

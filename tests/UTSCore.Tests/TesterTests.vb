@@ -199,6 +199,20 @@ Public Class TesterTests
     End Sub
 
     <Fact>
+    Public Sub AllFailRunOfSelectedRowsFailsWhenAnEarlierRowFails()
+        Dim station = LoadStation("Retry.xml")
+        Dim tester = UtsTester.CreateTester()
+        tester.TestFailMode = UtsTester.TestFailModeEnum.AllFail
+        tester.TestNodes({PlanRow(station, "failing"), PlanRow(station, "after")})
+        Assert.Equal(TestResult.TestResultEnum.Fail, tester.TestResult.TestResult)
+        tester.TestChildNodes(PlanRow(station, "Main").RowNodes)
+        Assert.Equal(TestResult.TestResultEnum.Fail, tester.TestResult.TestResult)
+        tester.TestBeginWithNode(PlanRow(station, "failing"))
+        Assert.Equal(TestResult.TestResultEnum.Fail, tester.TestResult.TestResult)
+        tester.TestFailMode = UtsTester.TestFailModeEnum.StepFail
+    End Sub
+
+    <Fact>
     Public Sub ControlRowsVariablesAndCallOfACustomModule()
         Dim station = LoadStation("Control.xml")
         Dim tester = UtsTester.CreateTester()

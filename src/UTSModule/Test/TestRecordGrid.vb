@@ -210,6 +210,7 @@ Namespace UTSModule.Test
 
         Private Sub UpdateTestModule(rowNodes As RowNodeCollection)
             _testModules.Clear()
+            _customModules.Clear()
             GetTestModule(_testModules, rowNodes)
         End Sub
 

@@ -227,6 +227,7 @@ Namespace UTSModule.Test
         ''' <param name="rowNodes"></param>
         Public Sub UpdateTestModule(rowNodes As RowNodeCollection)
             _testModules.Clear()
+            _customModules.Clear()
             GetTestModule(_testModules, rowNodes)
         End Sub
         ''' <summary>
@@ -873,7 +874,10 @@ Namespace UTSModule.Test
             Dim ret As New TestCommandReturn
             While node IsNot Nothing
                 If _exitTest Then Return GetExitTestReturn()
-                ret = ExecutePlan(node)
+                ' The first failure stays the result, so under AllFail a later passing node
+                ' cannot mask it.
+                Dim nodeRet = ExecutePlan(node)
+                If ret.ExecuteResult Then ret = nodeRet
                 If ret.ExecuteResult Then
                 ElseIf TestFailMode = TestFailModeEnum.StepFail Then
                     Exit While
@@ -931,7 +935,10 @@ Namespace UTSModule.Test
             Dim ret As New TestCommandReturn
             For Each n In nodes
                 If _exitTest Then Return GetExitTestReturn()
-                ret = ExecutePlan(n)
+                ' The first failure stays the result, so under AllFail a later passing node
+                ' cannot mask it.
+                Dim nodeRet = ExecutePlan(n)
+                If ret.ExecuteResult Then ret = nodeRet
                 If ret.ExecuteResult Then
                 ElseIf TestFailMode = TestFailModeEnum.StepFail Then
                     Exit For
@@ -975,7 +982,10 @@ Namespace UTSModule.Test
             Dim ret As New TestCommandReturn
             For Each n As RowNode In nodes
                 If _exitTest Then Return GetExitTestReturn()
-                ret = ExecutePlan(n)
+                ' The first failure stays the result, so under AllFail a later passing node
+                ' cannot mask it.
+                Dim nodeRet = ExecutePlan(n)
+                If ret.ExecuteResult Then ret = nodeRet
                 If ret.ExecuteResult Then
                 ElseIf TestFailMode = TestFailModeEnum.StepFail Then
                     Exit For
