@@ -1,4 +1,5 @@
 Imports UTS_Core.UTSModule.Test
+Imports UTS_Core.UTSModule.Test.StatusMonitor
 
 ''' <summary>
 ''' The port commands against the device stand-in (stubs/Device) at the far end of the virtual
@@ -53,6 +54,30 @@ Public Class SerialTests
             Assert.Equal("执行串口通讯接收异常", silent.ExecuteResultTipString)
         Finally
             UtsComportTask.Conn.CloseSerialPort()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ControllerLinkTimesOutATestCommandThatGetsNoAnswer()
+        Dim controller = ControllerComPortTask.CreateControllerPortTask()
+        Assert.True(controller.Conn.OpenSerialPort(PortA, 115200))
+        ControllerComPortStatusMonitor.ComportStatus = ComportStatusMonitor.ComPortConnectStatusEnum.Connected
+        controller.SendSyncTime = Now
+        ' A line for another address, which the device stand-in leaves unanswered.
+        controller.TestSendData = New ControllerComPortTask.ControllerComPortData("00:02:PING")
+        TestCommandStatusMonitor.ControllerCommandStatus = TestCommandStatusMonitor.TestCommandStatusEnum.WaitingToSend
+        controller.StartTask()
+        Try
+            Dim watch = Stopwatch.StartNew()
+            Do Until TestCommandStatusMonitor.ControllerCommandStatus = TestCommandStatusMonitor.TestCommandStatusEnum.ReceiveTimeout OrElse watch.ElapsedMilliseconds > 2000
+                Threading.Thread.Sleep(10)
+            Loop
+            Assert.Equal(TestCommandStatusMonitor.TestCommandStatusEnum.ReceiveTimeout, TestCommandStatusMonitor.ControllerCommandStatus)
+        Finally
+            controller.EndTask()
+            Threading.Thread.Sleep(100)
+            controller.Conn.CloseSerialPort()
+            ControllerComPortStatusMonitor.ComportStatus = ComportStatusMonitor.ComPortConnectStatusEnum.UnConnected
         End Try
     End Sub
 End Class

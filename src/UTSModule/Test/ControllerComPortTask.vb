@@ -11,10 +11,17 @@ Namespace UTSModule.Test
     Public Class ControllerComPortTask
         Private _stateMachineTaskStatus As StateMachineStatus
         Public Sub StartTask()
+            _stateMachineTaskStatus = StateMachineStatus.Idle
             Try
                 ' The Try only covers creating and starting the task. Exceptions thrown inside
-                ' StateMachine are not caught here.
-                Dim task = New Task(AddressOf StateMachine)
+                ' StateMachine are not caught here. The task runs one pass every
+                ' StateMachineInterval ms until EndTask sets Quit.
+                Dim task = New Task(Sub()
+                                        Do
+                                            StateMachine()
+                                            Thread.Sleep(StateMachineInterval)
+                                        Loop Until _stateMachineTaskStatus = StateMachineStatus.Quit
+                                    End Sub)
                 task.Start()
             Catch ex As Exception
                 Console.WriteLine($"Utsport StartTask Error: {ex.Message},{ex.StackTrace}")
@@ -77,7 +84,9 @@ Namespace UTSModule.Test
         ''' current state. Quit exits before any handler runs.
         ''' </summary>
         Private Sub StateMachine()
-            Pretreatment()
+            SyncLock Conn.CacheData
+                Pretreatment()
+            End SyncLock
             Select Case _stateMachineTaskStatus
                 Case StateMachineStatus.Quit
                     Exit Sub
@@ -260,7 +269,10 @@ Namespace UTSModule.Test
                 ' Only one cached line is used per pass. Lines other than the two matched here are
                 ' dropped.
                 If Conn.CacheData.Count > 0 Then
-                    Dim cacheData = Conn.CacheData.Dequeue()
+                    Dim cacheData As ControllerComPortData
+                    SyncLock Conn.CacheData
+                        cacheData = Conn.CacheData.Dequeue()
+                    End SyncLock
 
                     Select Case cacheData.Command
                         Case "AUTS J_Controller V1.0"
@@ -286,10 +298,10 @@ Namespace UTSModule.Test
             If Conn.SendTextAppendCrLf(sendData) Then
                 ComportWriteFailCount = 0
                 WaitReplyStartTime = Now
-                StatusMonitor.TestCommandStatusMonitor.TestCommandStatus = StatusMonitor.TestCommandStatusMonitor.TestCommandStatusEnum.WaitingToReceive
+                StatusMonitor.TestCommandStatusMonitor.ControllerCommandStatus = StatusMonitor.TestCommandStatusMonitor.TestCommandStatusEnum.WaitingToReceive
                 _stateMachineTaskStatus = StateMachineStatus.WaitReply
             Else
-                StatusMonitor.TestCommandStatusMonitor.TestCommandStatus = StatusMonitor.TestCommandStatusMonitor.TestCommandStatusEnum.SendingFailure
+                StatusMonitor.TestCommandStatusMonitor.ControllerCommandStatus = StatusMonitor.TestCommandStatusMonitor.TestCommandStatusEnum.SendingFailure
                 ComportWriteFailCount += 1
                 If ComportWriteFailCount >= ComportWriteMaxFailCount Then
                     ComportWriteFailCount = 0
@@ -351,7 +363,8 @@ Namespace UTSModule.Test
         ''' </summary>
         Public Class ControllerComPort
             ''' <summary>
-            ''' DataReceived is raised on a pool thread, not on the state machine's thread.
+            ''' DataReceived is raised on a pool thread, not on the state machine's thread, so
+            ''' CacheData is filled and read under its own lock.
             ''' </summary>
             Private WithEvents Comport As SerialPort = New SerialPort
             Private ReadOnly _receiveString As New System.Text.StringBuilder
@@ -439,17 +452,21 @@ Namespace UTSModule.Test
 
 
                 Try
-                    Comport.Read(receiveBuffer, 0, l)
+                    l = Comport.Read(receiveBuffer, 0, l)
                 Catch ex As Exception
                     Console.WriteLine($"Controler ReceiveData Error:{ex.Message}")
                     Return {}
                 End Try
 
+                ' Read may return fewer bytes than BytesToRead reported, so only those are kept.
+                ReDim Preserve receiveBuffer(l - 1)
                 Return receiveBuffer
             End Function
             Private Sub ComPort_DataReceived(sender As Object, e As SerialDataReceivedEventArgs) Handles Comport.DataReceived
-                Dim receiveBuffer = ReceiveData()
-                DealReceivedData(receiveBuffer)
+                SyncLock CacheData
+                    Dim receiveBuffer = ReceiveData()
+                    DealReceivedData(receiveBuffer)
+                End SyncLock
 
             End Sub
             Public Function SendText(sendString As String) As Boolean

@@ -112,11 +112,13 @@ Namespace UTSModule.Test
             If receiveBytes = 0 Then Return New Byte() {}
             Dim ba(receiveBytes - 1) As Byte
             Try
-                Comport.Read(ba, 0, receiveBytes)
+                receiveBytes = Comport.Read(ba, 0, receiveBytes)
             Catch ex As Exception
                 Console.WriteLine($"UtsComport ReceiveData Error:{ex.Message}")
                 Return New Byte() {}
             End Try
+            ' Read may return fewer bytes than BytesToRead reported, so only those are kept.
+            ReDim Preserve ba(receiveBytes - 1)
             Return ba
 
         End Function
@@ -158,11 +160,13 @@ Namespace UTSModule.Test
 
         ''' <summary>
         ''' SerialPort raises this event on a secondary thread, so CacheData is filled from that
-        ''' thread.
+        ''' thread, under the same lock that its readers take.
         ''' </summary>
         Friend Sub ComPort_DataReceived(sender As Object, e As SerialDataReceivedEventArgs)
-            Dim receiveBuffer() As Byte = ReceiveData()
-            DealReceivedData(receiveBuffer)
+            SyncLock CacheData
+                Dim receiveBuffer() As Byte = ReceiveData()
+                DealReceivedData(receiveBuffer)
+            End SyncLock
         End Sub
 
         Public ReadOnly Property ReceivedData As UtsComPortData
