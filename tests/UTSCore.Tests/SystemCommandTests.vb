@@ -1,6 +1,7 @@
 Imports UTS_Core.UTSModule
 Imports UTS_Core.UTSModule.Test.Command.SystemCommand
 Imports UTS_Core.UTSModule.Test.Controls
+Imports UTS_Core.UTSModule.Test.StatusMonitor
 
 ''' <summary>
 ''' The system and process commands that need no device, built through TestCommandManger. The
@@ -49,11 +50,19 @@ Public Class SystemCommandTests
             Assert.True(input.ExecuteResult)
             Assert.Equal("sn42", input.RecordValue)
         End Using
-        Using Answer(Of UtsMsgBox)(Sub(box) box.BtnNo.PerformClick())
+        Dim answered As UtsMsgBox = Nothing
+        Using Answer(Of UtsMsgBox)(Sub(box)
+                                       answered = box
+                                       box.BtnNo.PerformClick()
+                                   End Sub)
             Dim message = Run("System", "Show_MessageBox", "Is the LED on?", "4", "LED", "Yes")
             Assert.False(message.ExecuteResult)
             Assert.Equal("No", message.RecordValue)
         End Using
+        ' A station key pressed after the box has closed no longer reaches it.
+        UtsKeyValueMonitor.UtsKeyValue = UtsKeyValueMonitor.UtsKeyValueEnum.Yes
+        UtsKeyValueMonitor.UtsKeyValue = UtsKeyValueMonitor.UtsKeyValueEnum.None
+        Assert.Equal(DialogResult.Cancel, answered.DialogResult)
 
         Dim tip As New utsLabel
         ShowTipsExecutor.TipControl = tip

@@ -56,8 +56,13 @@ Public Class UtsMsgBox
             BtnNo.Text = "否"
         End If
 
-        ' Hardware keys are listened to only after the form is shown and its text is filled in.
+        ' Hardware keys are listened to only after the form is shown and its text is filled in,
+        ' until it closes.
         AddHandler UtsKeyValueMonitor.UtsKeyDown, AddressOf UtsKeyDownCallback
+    End Sub
+
+    Private Sub UtsMsgBox_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        RemoveHandler UtsKeyValueMonitor.UtsKeyDown, AddressOf UtsKeyDownCallback
     End Sub
 
     Private Sub UtsKeyDownCallback(sender As Object, e As UtsKeyDownEventArgs)
