@@ -328,6 +328,7 @@ Public Class StationPlanGridTests
             Assert.Contains("Parameters", editor.Tips.Text)
         End Using
     End Sub
+
     <Fact>
     Public Sub ModuleLabelsAndRecordNamesAreUniqueIgnoringCase()
         Using editor As New PlanEditor(), boxes As New ModalBoxes
