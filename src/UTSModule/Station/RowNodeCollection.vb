@@ -169,9 +169,9 @@ Namespace UTSModule.Station
         Private Sub AddNodeUpdateStationPlan(pNode As RowNode)
             ' Copies this row's StationPlan to every descendant, going deeper only into rows that
             ' have children.
-            For Each Me1 As RowNode In pNode.RowNodes
-                Me1.StationPlan = pNode.StationPlan
-                If Me1.Count > 0 Then AddNodeUpdateStationPlan(Me1)
+            For Each child As RowNode In pNode.RowNodes
+                child.StationPlan = pNode.StationPlan
+                If child.Count > 0 Then AddNodeUpdateStationPlan(child)
             Next
         End Sub
 
@@ -263,8 +263,8 @@ Namespace UTSModule.Station
             ' Each child relies on its RowIndex and PrevNode already being set.
             node.RowList.Insert(node.RowListIndex, node)
 
-            For Each Me1 As RowNode In node.RowNodes
-                AddNodeUpdateRowList(node, Me1)
+            For Each child As RowNode In node.RowNodes
+                AddNodeUpdateRowList(node, child)
             Next
         End Sub
 
