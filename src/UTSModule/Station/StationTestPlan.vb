@@ -130,12 +130,12 @@ Public Class StationTestPlan
         XDoc.Load(path)
 
         'Station Plan attributes
-        Dim XmlElement1 = XDoc.SelectSingleNode("UtsStationPlan")
+        Dim planNode = XDoc.SelectSingleNode("UtsStationPlan")
 
         ' A missing UtsStationPlan root fails here with a null reference. A child that is not an
         ' element, such as an XML comment, fails the cast below. Any element name other than
         ' Properties or RowNodes throws.
-        For Each X1 As XmlNode In XmlElement1.ChildNodes
+        For Each X1 As XmlNode In planNode.ChildNodes
             Dim E1 As XmlElement = CType(X1, XmlElement)
             Select Case E1.LocalName
                 Case "Properties"
