@@ -383,7 +383,7 @@ Namespace UTSModule.Station
                 ' Only the active cell's color is saved. Grid_MouseEnter paints it back over
                 ' columns 3 to 18 of that row.
                 leaveColor = _grd.ActiveCell.BackColor '记录一下移出前单元格的原背景色
-                _grd.Range(leaveRow, 3, leaveRow, 18).BackColor = Color.LightCyan
+                _grd.Range(leaveRow, ColNames.Result, leaveRow, ColNames.ErrorMessage).BackColor = Color.LightCyan
             End If
 
         End Sub
@@ -401,7 +401,7 @@ Namespace UTSModule.Station
             If (leaveRow > 0) Then
                 ' Errors while restoring are swallowed.
                 Try
-                    _grd.Range(leaveRow, 3, leaveRow, 18).BackColor = leaveColor
+                    _grd.Range(leaveRow, ColNames.Result, leaveRow, ColNames.ErrorMessage).BackColor = leaveColor
                 Catch ex As Exception
 
                 End Try
@@ -419,7 +419,7 @@ Namespace UTSModule.Station
             Dim rowIDX As Integer
             Dim nextRowIdx As Integer = startRowIdx
             Dim nextLstRowIdx As Integer = GetRowNodeLevel(grd, nextRowIdx)
-            If (rowType = 1) Then
+            If (rowType = RowNode.RowTypeEnum.Module) Then
                 Do
                     If (nextRowIdx < Grid.Rows) Then
                         nextRowIdx += 1
@@ -430,7 +430,7 @@ Namespace UTSModule.Station
                 Loop Until (nextLstRowIdx <= startLstRowIdx Or nextRowIdx >= Grid.Rows)
                 rowIDX = nextRowIdx - 1
                 LockGridAutoRedraw()
-                grd.Range(startRowIdx, 3, rowIDX, 18).BackColor = backColor
+                grd.Range(startRowIdx, ColNames.Result, rowIDX, ColNames.ErrorMessage).BackColor = backColor
                 UnLockGridAutoRedraw()
             End If
 
@@ -534,19 +534,19 @@ Namespace UTSModule.Station
             LockGridAutoRedraw()
             Dim foreClr As Color = GetRowNodeForeColor(node)
             With _grd
-                .Range(rowIdx, 3, rowIdx, 18).ForeColor = foreClr
+                .Range(rowIdx, ColNames.Result, rowIdx, ColNames.ErrorMessage).ForeColor = foreClr
                 If Not node.SaveToDb Then
                     .Cell(rowIdx, ColNames.RecordName).ForeColor = Color.DarkGray
                 End If
                 ' A row with neither command type nor description has its text painted in the
                 ' CommandType cell's back color. It shows blank without losing its values.
                 If (node.CommandType = "" And node.Description = "") Then
-                    .Range(rowIdx, 3, rowIdx, 18).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
+                    .Range(rowIdx, ColNames.Result, rowIdx, ColNames.ErrorMessage).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
                 End If
                 ' Fixed module rows hide CommandType through ErrorMessage (columns 10 to 18) the
                 ' same way.
                 If node.RowType = RowNode.RowTypeEnum.FixedModule Then
-                    .Range(rowIdx, 10, rowIdx, 18).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
+                    .Range(rowIdx, ColNames.CommandType, rowIdx, ColNames.ErrorMessage).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
                 End If
                 For i As Integer = 0 To node.RowNodes.Count - 1
                     Call NodeActionChanged(node.RowNodes(i), node.Action)
@@ -566,15 +566,15 @@ Namespace UTSModule.Station
             Dim rowIdx As Integer = node.RowListIndex
             Dim foreClr As Color = GetRowNodeForeColor(node)
             With _grd
-                .Range(rowIdx, 3, rowIdx, 18).ForeColor = foreClr
+                .Range(rowIdx, ColNames.Result, rowIdx, ColNames.ErrorMessage).ForeColor = foreClr
                 If Not node.SaveToDb Then
                     .Cell(rowIdx, ColNames.RecordName).ForeColor = Color.DarkGray
                 End If
                 If (node.CommandType = "" And node.Description = "") Then
-                    .Range(rowIdx, 3, rowIdx, 18).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
+                    .Range(rowIdx, ColNames.Result, rowIdx, ColNames.ErrorMessage).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
                 End If
                 If node.RowType = RowNode.RowTypeEnum.FixedModule Then
-                    .Range(rowIdx, 10, rowIdx, 18).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
+                    .Range(rowIdx, ColNames.CommandType, rowIdx, ColNames.ErrorMessage).ForeColor = .Cell(rowIdx, ColNames.CommandType).BackColor
                 End If
                 For i As Integer = 0 To node.RowNodes.Count - 1
                     Call NodeActionChanged(node.RowNodes(i), action)
@@ -590,7 +590,7 @@ Namespace UTSModule.Station
             End If
             Dim RowIdx As Integer
             For RowIdx = startRow To endRow
-                grd.Cell(RowIdx, 2).Text = IsCheck.ToString
+                grd.Cell(RowIdx, ColNames.Action).Text = IsCheck.ToString
             Next
         End Sub
 
@@ -631,8 +631,8 @@ Namespace UTSModule.Station
                 gOldRowType = GetRowType(_grd, gMouseOldRow)
                 Try
                     If ((RowIdx <> gMouseOldRow) Or (ColIdx <> gMouseOldCol)) Then
-                        If (gOldRowType <> 0) Then
-                            _grd.Range(gMouseOldRow, 3, gMouseOldRow, 18).BackColor = Color.White
+                        If (gOldRowType <> RowNode.RowTypeEnum.FixedModule) Then
+                            _grd.Range(gMouseOldRow, ColNames.Result, gMouseOldRow, ColNames.ErrorMessage).BackColor = Color.White
                             _grd.Cell(gMouseOldRow, gMouseOldCol).FontBold = False
                             If gOldRowType = RowNode.RowTypeEnum.Module Then
                                 Mouse_MoveOnNode_BackColorRepain(_grd, gOldRowType, gMouseOldRow, Color.White)
@@ -641,9 +641,9 @@ Namespace UTSModule.Station
                         gMouseOldRow = RowIdx
                         gMouseOldCol = ColIdx
                     Else
-                        If (gRowType <> 0) Then
+                        If (gRowType <> RowNode.RowTypeEnum.FixedModule) Then
                             ' Alpha 40 keeps the LemonChiffon tint faint.
-                            _grd.Range(RowIdx, 3, RowIdx, 18).BackColor = Color.FromArgb(40, Color.LemonChiffon)
+                            _grd.Range(RowIdx, ColNames.Result, RowIdx, ColNames.ErrorMessage).BackColor = Color.FromArgb(40, Color.LemonChiffon)
                             _grd.Cell(RowIdx, ColIdx).FontBold = True
                             If gRowType = RowNode.RowTypeEnum.Module Then
                                 Mouse_MoveOnNode_BackColorRepain(_grd, gRowType, RowIdx, Color.FromArgb(40, Color.LemonChiffon))
@@ -714,7 +714,7 @@ Namespace UTSModule.Station
         ''' Column 8 is Description. It also hosts the tree and the expand icon that Grid_Click
         ''' hit-tests.
         ''' </summary>
-        Private _drawCol As Int32 = 8                   ' 运算符号在Grid的显示列
+        Private _drawCol As Int32 = ColNames.Description    ' 运算符号在Grid的显示列
         Private _drawStartRow As Int32 = 1              ' 显示树节点的起始行
         Private _debugMode As Boolean
 
@@ -767,7 +767,7 @@ Namespace UTSModule.Station
 
                 ' Tree.Col 8 is Description, matching _drawCol.
                 .Tree.Row = 2                       ' 树参数的行
-                .Tree.Col = 8                       ' 树参数的列
+                .Tree.Col = ColNames.Description    ' 树参数的列
                 .Tree.ShowLines = True              ' 显示结构线
                 .Tree.CheckBoxes = False            ' 使用复选框
                 .Tree.Nodes.Clear()
@@ -939,23 +939,23 @@ Namespace UTSModule.Station
                 Dim actionb As Boolean = .Cell(row, ColNames.Action).BooleanValue
                 Dim foreClr As Color = GetRowNodeForeColor(node)
                 If node.RowType = RowNode.RowTypeEnum.FixedModule Then
-                    .Range(row, 3, row, 18).FontSize = 10
-                    .Range(row, 3, row, 18).BackColor = Color.PeachPuff
-                    .Range(row, 3, row, 18).ForeColor = Color.Blue
-                    .Range(row, 3, row, 18).FontBold = True
-                    .Range(row, 3, row, 18).Locked = True
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).FontSize = 10
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).BackColor = Color.PeachPuff
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).ForeColor = Color.Blue
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).FontBold = True
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).Locked = True
                 ElseIf node.RowType = RowNode.RowTypeEnum.Module Then
                     If .Cell(row, ColNames.Action).BooleanValue Then
-                        .Range(row, 3, row, 18).ForeColor = Color.DeepPink
+                        .Range(row, ColNames.Result, row, ColNames.ErrorMessage).ForeColor = Color.DeepPink
                     Else
-                        .Range(row, 3, row, 18).ForeColor = Color.DarkGray
+                        .Range(row, ColNames.Result, row, ColNames.ErrorMessage).ForeColor = Color.DarkGray
                     End If
-                    .Range(row, 3, row, 18).FontSize = 8
-                    .Range(row, 3, row, 18).FontBold = False
-                    .Range(row, 3, row, 18).Locked = False
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).FontSize = 8
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).FontBold = False
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).Locked = False
                 Else
-                    .Range(row, 3, row, 18).ForeColor = foreClr
-                    .Range(row, 3, row, 18).Locked = False
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).ForeColor = foreClr
+                    .Range(row, ColNames.Result, row, ColNames.ErrorMessage).Locked = False
                 End If
 
             End With
