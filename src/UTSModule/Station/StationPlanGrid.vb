@@ -827,8 +827,7 @@ Namespace UTSModule.Station
                 UpdateColAlignment()
                 UnLockGridAutoRedraw()
             End With
-            Dim gd As Integer = _grd.DefaultRowHeight
-            Console.WriteLine(gd)
+            Console.WriteLine(_grd.DefaultRowHeight)
         End Sub
 
         Private Sub UpdateColAlignment()
