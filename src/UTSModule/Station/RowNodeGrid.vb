@@ -36,9 +36,8 @@ Public Class RowNodeGrid
     End Enum
 
     ''' <summary>
-    ''' The row numbers used as literals throughout (2 RowType, 12 ErrorCode, 14 CommandType, 15
-    ''' Command, 16 Parameters and so on) equal these enum positions, so reordering or inserting a
-    ''' member shifts every literal out of step.
+    ''' Values are grid row indexes: InitializeGrid writes each member's name into its row, and the
+    ''' parameter rows run from Parameters on. Max is the fixed row count.
     ''' </summary>
     Enum RowNames
         ColName
@@ -140,32 +139,32 @@ Public Class RowNodeGrid
             .Column(1).Locked = True
 
             'Initialize combobox cell
-            .Cell(2, 2).CellType = FlexCell.CellTypeEnum.ComboBox
-            .Cell(4, 2).CellType = FlexCell.CellTypeEnum.ComboBox
-            .Cell(12, 2).CellType = FlexCell.CellTypeEnum.ComboBox
-            .Cell(15, 2).CellType = FlexCell.CellTypeEnum.ComboBox
-            .Cell(14, 2).CellType = FlexCell.CellTypeEnum.ComboBox
+            .Cell(RowNames.RowType, 2).CellType = FlexCell.CellTypeEnum.ComboBox
+            .Cell(RowNames.ControlType, 2).CellType = FlexCell.CellTypeEnum.ComboBox
+            .Cell(RowNames.ErrorCode, 2).CellType = FlexCell.CellTypeEnum.ComboBox
+            .Cell(RowNames.Command, 2).CellType = FlexCell.CellTypeEnum.ComboBox
+            .Cell(RowNames.CommandType, 2).CellType = FlexCell.CellTypeEnum.ComboBox
 
             'Set the cells to checkbox style
-            .Cell(6, 2).CellType = FlexCell.CellTypeEnum.CheckBox
-            .Cell(7, 2).CellType = FlexCell.CellTypeEnum.CheckBox
-            .Cell(8, 2).CellType = FlexCell.CellTypeEnum.CheckBox
+            .Cell(RowNames.ActionEn, 2).CellType = FlexCell.CellTypeEnum.CheckBox
+            .Cell(RowNames.Action, 2).CellType = FlexCell.CellTypeEnum.CheckBox
+            .Cell(RowNames.SaveToDb, 2).CellType = FlexCell.CellTypeEnum.CheckBox
 
             '保存为True的时候 行动单元才有效
             '选中保存或不保存，设置行文本颜色前景 如果保存 颜色跟随action，不保存的话，用灰色
 
-            .Cell(6, 2).Locked = True
+            .Cell(RowNames.ActionEn, 2).Locked = True
 
 
             ''设置部分颜色：单元格控制行
-            .Range(14, 2, 14, 2).BackColor = Color.LemonChiffon
-            .Range(15, 2, 15, 2).BackColor = Color.Beige
-            .Range(15, 2, 15, 2).FontSize = 10
-            .Range(15, 2, 15, 2).FontBold = True
+            .Range(RowNames.CommandType, 2, RowNames.CommandType, 2).BackColor = Color.LemonChiffon
+            .Range(RowNames.Command, 2, RowNames.Command, 2).BackColor = Color.Beige
+            .Range(RowNames.Command, 2, RowNames.Command, 2).FontSize = 10
+            .Range(RowNames.Command, 2, RowNames.Command, 2).FontBold = True
 
 
-            .Range(5, 2, 5, 2).BackColor = Color.MistyRose
-            .Range(5, 2, 5, 2).FontSize = 10
+            .Range(RowNames.Description, 2, RowNames.Description, 2).BackColor = Color.MistyRose
+            .Range(RowNames.Description, 2, RowNames.Description, 2).FontSize = 10
 
 
             ' Every combo cell in this grid draws its items from ComboBox(0). The list is replaced
@@ -209,14 +208,14 @@ Public Class RowNodeGrid
             Dim txt As String = _grd.Cell(e.Row, e.Col).Text
             Dim rowNodeChangeType As RowNodeChangedEventArgs.RowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.None
             Select Case e.Row
-                Case 7                 '0/1 按钮
+                Case RowNames.Action '0/1 按钮
                     Me.ActiveRowNode.Action = _grd.Cell(e.Row, e.Col).BooleanValue
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.Action
-                Case 3                                      '标签 文字修改
+                Case RowNames.Label '标签 文字修改
                     Me.ActiveRowNode.Label = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.Label
-                Case 14                                     '指令种类 下拉修改 if 与控制关联
-                    Dim cmdType As String = _grd.Cell(14, 2).Text
+                Case RowNames.CommandType '指令种类 下拉修改 if 与控制关联
+                    Dim cmdType As String = _grd.Cell(RowNames.CommandType, 2).Text
                     ' A different command type clears Command and Parameters. With Command empty,
                     ' Action turns False, and the grid drops back to the bare parameter
                     ' placeholder.
@@ -231,10 +230,10 @@ Public Class RowNodeGrid
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.CommandType
                 ' ControlType is stored but no change type is set, so no RowNodeTextChanged event
                 ' is raised for this row.
-                Case 4                                  '控制类型
-                    Me.ActiveRowNode.ControlType = _grd.Cell(4, 2).Text
-                Case 15
-                    Dim cmdName As String = _grd.Cell(15, 2).Text
+                Case RowNames.ControlType '控制类型
+                    Me.ActiveRowNode.ControlType = _grd.Cell(RowNames.ControlType, 2).Text
+                Case RowNames.Command
+                    Dim cmdName As String = _grd.Cell(RowNames.Command, 2).Text
                     ' A different command rebuilds Parameters from the command definition, one
                     ' cloned entry per defined parameter; a command with no definition gets none.
                     ' Action follows whether a command name is set.
@@ -252,51 +251,51 @@ Public Class RowNodeGrid
                     End If
                     Me.ActiveRowNode.Command = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.Command
-                Case 12                                 '错误码
-                    Dim errCodeMsg = _grd.Cell(12, 2).Text
+                Case RowNames.ErrorCode '错误码
+                    Dim errCodeMsg = _grd.Cell(RowNames.ErrorCode, 2).Text
                     ' The drop-down lists code and message together. Only the code part is stored,
                     ' and the cell is rewritten to show the code alone.
                     Dim errCode = ErrCodeManager.CodeMsgToCode(errCodeMsg)
                     If Not String.Compare(Me.ActiveRowNode.ErrorCode, errCode) = 0 Then
                         Me.ActiveRowNode.ErrorCode = errCode
                         Me.ActiveRowNode.ErrorMessage = Me._errCodeManager(Me.ActiveRowNode.ErrorCode).Msg
-                        _grd.Cell(12, 2).Text = errCode
+                        _grd.Cell(RowNames.ErrorCode, 2).Text = errCode
 
-                        _grd.Cell(12, 2).BackColor = _errCodeManager(ActiveRowNode.ErrorCode).Color
-                        _grd.Cell(13, 2).BackColor = _grd.Cell(12, 2).BackColor
+                        _grd.Cell(RowNames.ErrorCode, 2).BackColor = _errCodeManager(ActiveRowNode.ErrorCode).Color
+                        _grd.Cell(RowNames.ErrorMessage, 2).BackColor = _grd.Cell(RowNames.ErrorCode, 2).BackColor
                         Me.ErrCodeChanged(Me.ActiveRowNode)
                     End If
 
                     Me.ActiveRowNode.ErrorCode = errCode
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.ErrorCode
-                Case 13
+                Case RowNames.ErrorMessage
                     Me.ActiveRowNode.ErrorMessage = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.ErrorMessage
-                Case 2
+                Case RowNames.RowType
                     ' Enum.Parse throws an ArgumentException for text that is not a RowTypeEnum
                     ' name.
                     Me.ActiveRowNode.RowType = [Enum].Parse(GetType(RowNode.RowTypeEnum), txt)
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.RowType
-                Case 5
+                Case RowNames.Description
                     Me.ActiveRowNode.Description = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.Description
-                Case 8
+                Case RowNames.SaveToDb
                     Me.ActiveRowNode.SaveToDb = _grd.Cell(e.Row, e.Col).BooleanValue
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.SaveToDb
-                Case 9
+                Case RowNames.RecordName
                     Me.ActiveRowNode.RecordName = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.RecordName
-                Case 10
+                Case RowNames.Retry
                     Me.ActiveRowNode.Retry = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.Retry
-                Case 11
+                Case RowNames.RetryInterval
                     Me.ActiveRowNode.RetryInterval = txt
                     rowNodeChangeType = RowNodeChangedEventArgs.RowNodeChangeType.RetryInterval
-                Case Is >= 16
+                Case Is >= RowNames.Parameters
                     ' Parameter rows start at 16, so row 18 edits Parameters(2). The placeholder
                     ' row 16 shown for a node without parameters falls outside the list and is
                     ' ignored like a row with no change type.
-                    Dim i As Integer = e.Row - 16
+                    Dim i As Integer = e.Row - RowNames.Parameters
                     If i > Me.ActiveRowNode.Parameters.Count - 1 Then
                         Exit Select
                     End If
@@ -334,9 +333,9 @@ Public Class RowNodeGrid
     ''' remains.
     ''' </summary>
     Private Sub CommandChanged(node As RowNode)
-        _grd.Rows = 16 + node.Parameters.Count
+        _grd.Rows = RowNames.Parameters + node.Parameters.Count
         For i = 0 To node.Parameters.Count - 1
-            Dim row = 16 + i
+            Dim row = RowNames.Parameters + i
             _grd.Cell(row, 1).Text = node.Parameters(i).Desc
             _grd.Cell(row, 2).Text = node.Parameters(i).Value
         Next
@@ -350,16 +349,16 @@ Public Class RowNodeGrid
     ''' </summary>
     Private Sub CommandTypeChanged(node As RowNode)
         _grd.Rows = RowNames.Max
-        _grd.Cell(15, 2).Text = node.Command
-        _grd.Cell(16, 1).Text = RowNames.Parameters.ToString()
-        _grd.Cell(16, 2).Text = ""
+        _grd.Cell(RowNames.Command, 2).Text = node.Command
+        _grd.Cell(RowNames.Parameters, 1).Text = RowNames.Parameters.ToString()
+        _grd.Cell(RowNames.Parameters, 2).Text = ""
 
 
         _grd.Range(1, 1, _grd.Rows - 1, 1).BackColor = Color.LightGray
         _grd.Range(1, 1, _grd.Rows - 1, 1).Alignment = FlexCell.AlignmentEnum.CenterMiddle
     End Sub
     Private Sub ErrCodeChanged(node As RowNode)
-        _grd.Cell(13, 2).Text = node.ErrorMessage
+        _grd.Cell(RowNames.ErrorMessage, 2).Text = node.ErrorMessage
     End Sub
 
     Private Sub Grid_ComboClick(sender As Object, e As FlexCell.Grid.ComboClickEventArgs)
@@ -372,7 +371,7 @@ Public Class RowNodeGrid
         _grdSingleRowDropRow = e.Row
         _grdSingleRowDropCol = e.Col
         Select Case e.Row
-            Case 4
+            Case RowNames.ControlType
                 _grd.ComboBox(0).Items.Clear()
                 ' Needs ActiveRowNode and its ParentNode to be set. Under an "If" parent the
                 ' choices are its branches; otherwise a new block kind.
@@ -384,16 +383,16 @@ Public Class RowNodeGrid
                     _grd.ComboBox(0).Items.Add("While")
                     _grd.ComboBox(0).Items.Add("If")
                 End If
-            Case 14
+            Case RowNames.CommandType
                 _grd.ComboBox(0).Items.Clear()
                 _grd.ComboBox(0).Items.AddRange(Me._testCmdManager.GetCommandTypes())
-            Case 15
+            Case RowNames.Command
                 _grd.ComboBox(0).Items.Clear()
                 _grd.ComboBox(0).Items.AddRange(Me._testCmdManager.GetCommandNames(ActiveRowNode.CommandType))
-            Case 12
+            Case RowNames.ErrorCode
                 _grd.ComboBox(0).Items.Clear()
                 _grd.ComboBox(0).Items.AddRange(Me._errCodeManager.GetAllCodeAndMsg())
-            Case 2
+            Case RowNames.RowType
                 _grd.ComboBox(0).Items.Clear()
                 ' FixedModule is not offered here as a row type.
                 _grd.ComboBox(0).Items.Add(RowNode.RowTypeEnum.Control)
@@ -402,11 +401,11 @@ Public Class RowNodeGrid
 
             ' Row 16 is a combo only when the command is "Call" (set in AfterSelectUpdateGrid); it
             ' lists custom module names.
-            Case 16
+            Case RowNames.Parameters
                 _grd.ComboBox(0).Items.Clear()
                 _grd.ComboBox(0).Items.AddRange(Test.UtsTester.CreateTester().GetCustomModuleName())
 
-            Case 13
+            Case RowNames.ErrorMessage
         End Select
     End Sub
 
@@ -551,85 +550,85 @@ Public Class RowNodeGrid
             .Column(col).Locked = Not node.CanChangeContent
 
             If node.Parameters.Count > 0 Then
-                _grd.Rows = 16 + node.Parameters.Count
+                _grd.Rows = RowNames.Parameters + node.Parameters.Count
 
                 If node.Command = "Call" Then
                     ' Row 16 keeps the cell type of the previous node unless it is reset here on
                     ' every load.
-                    .Cell(16, col).CellType = FlexCell.CellTypeEnum.ComboBox
+                    .Cell(RowNames.Parameters, col).CellType = FlexCell.CellTypeEnum.ComboBox
                 Else
-                    .Cell(16, col).CellType = FlexCell.CellTypeEnum.TextBox
+                    .Cell(RowNames.Parameters, col).CellType = FlexCell.CellTypeEnum.TextBox
                 End If
 
                 For i = 0 To node.Parameters.Count - 1
-                    _grd.Cell(16 + i, 1).Text = node.Parameters(i).Desc
-                    _grd.Cell(16 + i, col).Text = node.Parameters(i).Value
+                    _grd.Cell(RowNames.Parameters + i, 1).Text = node.Parameters(i).Desc
+                    _grd.Cell(RowNames.Parameters + i, col).Text = node.Parameters(i).Value
                 Next
             Else
                 _grd.Rows = RowNames.Max
-                _grd.Cell(16, 1).Text = RowNames.Parameters.ToString()
-                _grd.Cell(16, col).CellType = FlexCell.CellTypeEnum.TextBox
-                _grd.Cell(16, col).Text = ""
+                _grd.Cell(RowNames.Parameters, 1).Text = RowNames.Parameters.ToString()
+                _grd.Cell(RowNames.Parameters, col).CellType = FlexCell.CellTypeEnum.TextBox
+                _grd.Cell(RowNames.Parameters, col).Text = ""
             End If
-            _grd.Cell(1, col).Text = LineNumber.ToString()
+            _grd.Cell(RowNames.LineNumber, col).Text = LineNumber.ToString()
 
-            _grd.Cell(2, col).Text = node.RowType.ToString()
+            _grd.Cell(RowNames.RowType, col).Text = node.RowType.ToString()
             ' ActionEn is read-only (locked in InitializeGrid) and only mirrors the line's enable
             ' state.
-            _grd.Cell(6, col).Text = LineActionEn.ToString()
-            _grd.Cell(7, col).Text = IIf(node.Action, "1", "0").ToString()
-            _grd.Cell(12, col).Text = node.ErrorCode.ToString()
-            _grd.Cell(13, col).Text = node.ErrorMessage.ToString()
-            _grd.Cell(15, col).Text = node.Command.ToString()
-            _grd.Cell(14, col).Text = node.CommandType.ToString()
-            _grd.Cell(3, col).Text = node.Label.ToString()
-            _grd.Cell(5, col).Text = node.Description.ToString()
-            _grd.Cell(8, col).Text = node.SaveToDb.ToString()
-            _grd.Cell(9, col).Text = node.RecordName.ToString()
-            _grd.Cell(10, col).Text = node.Retry.ToString()
-            _grd.Cell(11, col).Text = node.RetryInterval.ToString()
+            _grd.Cell(RowNames.ActionEn, col).Text = LineActionEn.ToString()
+            _grd.Cell(RowNames.Action, col).Text = IIf(node.Action, "1", "0").ToString()
+            _grd.Cell(RowNames.ErrorCode, col).Text = node.ErrorCode.ToString()
+            _grd.Cell(RowNames.ErrorMessage, col).Text = node.ErrorMessage.ToString()
+            _grd.Cell(RowNames.Command, col).Text = node.Command.ToString()
+            _grd.Cell(RowNames.CommandType, col).Text = node.CommandType.ToString()
+            _grd.Cell(RowNames.Label, col).Text = node.Label.ToString()
+            _grd.Cell(RowNames.Description, col).Text = node.Description.ToString()
+            _grd.Cell(RowNames.SaveToDb, col).Text = node.SaveToDb.ToString()
+            _grd.Cell(RowNames.RecordName, col).Text = node.RecordName.ToString()
+            _grd.Cell(RowNames.Retry, col).Text = node.Retry.ToString()
+            _grd.Cell(RowNames.RetryInterval, col).Text = node.RetryInterval.ToString()
 
             ' The text colour follows the command type while the line is enabled, and is light
             ' grey while it is disabled.
-            Dim forColor = setRowTextForeColor(.Cell(14, col).Text, LineActionEn, node.RowType)
-            .Cell(14, col).ForeColor = forColor
+            Dim forColor = setRowTextForeColor(.Cell(RowNames.CommandType, col).Text, LineActionEn, node.RowType)
+            .Cell(RowNames.CommandType, col).ForeColor = forColor
 
-            .Cell(9, col).ForeColor = forColor
+            .Cell(RowNames.RecordName, col).ForeColor = forColor
 
 
             '行类型颜色设置
             Select Case node.RowType
                 Case RowNode.RowTypeEnum.Module
-                    .Range(2, col, 2, 2).BackColor = Color.PeachPuff
-                    .Range(2, col, 2, 2).ForeColor = Color.Blue
-                    .Range(2, col, 2, 2).FontBold = True
+                    .Range(RowNames.RowType, col, RowNames.RowType, 2).BackColor = Color.PeachPuff
+                    .Range(RowNames.RowType, col, RowNames.RowType, 2).ForeColor = Color.Blue
+                    .Range(RowNames.RowType, col, RowNames.RowType, 2).FontBold = True
                 Case Else
-                    .Range(2, col, 2, 2).BackColor = Color.White
-                    .Range(2, col, 2, 2).ForeColor = forColor
-                    .Range(2, col, 2, 2).FontBold = False
+                    .Range(RowNames.RowType, col, RowNames.RowType, 2).BackColor = Color.White
+                    .Range(RowNames.RowType, col, RowNames.RowType, 2).ForeColor = forColor
+                    .Range(RowNames.RowType, col, RowNames.RowType, 2).FontBold = False
             End Select
 
 
             ' The error code cell and its message cell share the colour defined for the code.
             ' Without a code both are white.
             If Not String.IsNullOrWhiteSpace(node.ErrorCode) Then
-                .Cell(12, col).BackColor = _errCodeManager(node.ErrorCode).Color
-                .Cell(13, col).BackColor = .Cell(12, col).BackColor
+                .Cell(RowNames.ErrorCode, col).BackColor = _errCodeManager(node.ErrorCode).Color
+                .Cell(RowNames.ErrorMessage, col).BackColor = .Cell(RowNames.ErrorCode, col).BackColor
             Else
-                .Cell(12, col).BackColor = Color.White
-                .Cell(13, col).BackColor = Color.White
+                .Cell(RowNames.ErrorCode, col).BackColor = Color.White
+                .Cell(RowNames.ErrorMessage, col).BackColor = Color.White
             End If
 
 
-            .Range(3, 2, _grd.Rows - 1, 2).ForeColor = forColor
+            .Range(RowNames.Label, 2, _grd.Rows - 1, 2).ForeColor = forColor
 
             ' RecordName is greyed unless the line is enabled and SaveToDb is checked. Its colour
             ' is recomputed after row 9 was set with the wider range above.
-            Dim isAction As Boolean = LineActionEn And .Cell(8, col).BooleanValue
-            forColor = setRowTextForeColor(.Cell(14, col).Text, isAction, node.RowType)
-            .Cell(9, col).ForeColor = forColor
+            Dim isAction As Boolean = LineActionEn And .Cell(RowNames.SaveToDb, col).BooleanValue
+            forColor = setRowTextForeColor(.Cell(RowNames.CommandType, col).Text, isAction, node.RowType)
+            .Cell(RowNames.RecordName, col).ForeColor = forColor
 
-            .Cell(15, 2).ForeColor = Color.Blue
+            .Cell(RowNames.Command, 2).ForeColor = Color.Blue
             .Range(1, 1, _grd.Rows - 1, 1).BackColor = Color.LightGray
             .Range(1, 1, _grd.Rows - 1, 1).Alignment = FlexCell.AlignmentEnum.CenterMiddle
             .ResumeLayout(False)
@@ -708,9 +707,9 @@ Public Class RowNodeGrid
         With _grd
             Select Case e.ChangeType
                 Case RowNodeChangedEventArgs.RowNodeChangeType.Action
-                    .Cell(7, Col).Text = IIf(rowNode.Action, "1", "0").ToString()
+                    .Cell(RowNames.Action, Col).Text = IIf(rowNode.Action, "1", "0").ToString()
                 Case RowNodeChangedEventArgs.RowNodeChangeType.SaveToDb
-                    .Cell(8, Col).Text = IIf(rowNode.SaveToDb, "1", "0").ToString()
+                    .Cell(RowNames.SaveToDb, Col).Text = IIf(rowNode.SaveToDb, "1", "0").ToString()
                 Case RowNodeChangedEventArgs.RowNodeChangeType.RowType
                     .Cell(RowNames.RowType, Col).Text = rowNode.RowType.ToString()
                 Case RowNodeChangedEventArgs.RowNodeChangeType.Label
@@ -725,10 +724,10 @@ Public Class RowNodeGrid
                     CommandChanged(rowNode)
                 Case RowNodeChangedEventArgs.RowNodeChangeType.Parameters
                     If rowNode.Parameters.Count > 0 Then
-                        .Rows = 16 + rowNode.Parameters.Count
+                        .Rows = RowNames.Parameters + rowNode.Parameters.Count
                         For i = 0 To rowNode.Parameters.Count - 1
-                            .Cell(16 + i, 1).Text = rowNode.Parameters(i).Desc
-                            .Cell(16 + i, Col).Text = rowNode.Parameters(i).Value
+                            .Cell(RowNames.Parameters + i, 1).Text = rowNode.Parameters(i).Desc
+                            .Cell(RowNames.Parameters + i, Col).Text = rowNode.Parameters(i).Value
                         Next
                     Else
                         .Rows = RowNames.Max
@@ -745,11 +744,11 @@ Public Class RowNodeGrid
                     .Cell(RowNames.ErrorCode, Col).Text = rowNode.ErrorCode
 
                     If Not String.IsNullOrWhiteSpace(rowNode.ErrorCode) Then
-                        .Cell(12, Col).BackColor = _errCodeManager(rowNode.ErrorCode).Color
-                        .Cell(13, Col).BackColor = .Cell(12, Col).BackColor
+                        .Cell(RowNames.ErrorCode, Col).BackColor = _errCodeManager(rowNode.ErrorCode).Color
+                        .Cell(RowNames.ErrorMessage, Col).BackColor = .Cell(RowNames.ErrorCode, Col).BackColor
                     Else
-                        .Cell(12, Col).BackColor = Color.White
-                        .Cell(13, Col).BackColor = Color.White
+                        .Cell(RowNames.ErrorCode, Col).BackColor = Color.White
+                        .Cell(RowNames.ErrorMessage, Col).BackColor = Color.White
                     End If
                 Case RowNodeChangedEventArgs.RowNodeChangeType.ErrorMessage
                     .Cell(RowNames.ErrorMessage, Col).Text = rowNode.ErrorMessage.ToString()
