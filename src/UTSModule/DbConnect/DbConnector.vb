@@ -209,13 +209,13 @@ Namespace UTSModule.DbConnect
         Public Shared Sub UtsAddColsToLocal(ByVal db As DbExecutor, ByVal dbName As String, ByVal tbName As String, ByVal field As Dictionary(Of String, String), Optional ByVal saveCache As Boolean = True)
             Dim localDb = UtsFilterDbName(db.DatabaseType, dbName)
             Dim remoteDb = dbName
-            For Each 欄位 In field
-                db.ExecuteNonQuery(db.CmdHelper.DbAddCol(localDb, tbName, 欄位.Key, 欄位.Value, True))
+            For Each keyValuePair In field
+                db.ExecuteNonQuery(db.CmdHelper.DbAddCol(localDb, tbName, keyValuePair.Key, keyValuePair.Value, True))
                 If saveCache = False Then
                     Continue For
                 End If
                 Dim remoteCmdHelper As DbCmdHelper = DbCmdHelper.CreateCmdHelper(UtsDb.RemoteDbType)
-                SaveCmdStringToCacheTable(db, remoteCmdHelper.DbAddCol(remoteDb, tbName, 欄位.Key, 欄位.Value, True))
+                SaveCmdStringToCacheTable(db, remoteCmdHelper.DbAddCol(remoteDb, tbName, keyValuePair.Key, keyValuePair.Value, True))
             Next
         End Sub
 
