@@ -42,8 +42,7 @@ Namespace UTSModule.DbConnect
 
         Public Shared Function SearchRowCount(ByVal db As DbExecutor, ByVal tbName As String, Optional ByVal condition As String = "") As Integer
             Dim cmd As String = db.CmdHelper.SearchCount(tbName, condition)
-            Dim count As Integer = db.ExecuteScalar(cmd)
-            Return count
+            Return db.ExecuteScalar(cmd)
         End Function
 
         Public Shared Sub UtsCreateTestLogTableToLocal(projectIndex As Integer, stationIndex As Integer)
@@ -1359,8 +1358,7 @@ Namespace UTSModule.DbConnect
             Using webResponse As WebResponse = request.GetResponse()
                 Dim webStream As Stream = webResponse.GetResponseStream()
                 Dim responseReader As StreamReader = New StreamReader(webStream)
-                Dim response As String = responseReader.ReadToEnd()
-                Return response
+                Return responseReader.ReadToEnd()
             End Using
         End Function
 
