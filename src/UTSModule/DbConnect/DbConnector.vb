@@ -436,7 +436,7 @@ Namespace UTSModule.DbConnect
 
             db.ClearDbParameter()
             db.AddDbParameter(DbType.AnsiString, "barcode", result.DUT_SN)
-            Dim condition As String = $"`{SnListTable.ColNames.BarCode}` = @barcode and `{SnListTable.ColNames.SnType}` = " & 2
+            Dim condition As String = $"`{SnListTable.ColNames.BarCode}` = @barcode and `{SnListTable.ColNames.SnType}` = " & CInt(ProcessStation.SnTypeEnum.Test)
             Dim cmd As String = db.CmdHelper.DbSearchCount(dbName, SnListTable.TableName, condition)
             If db.ExecuteScalar(cmd) > 0 Then Exit Sub
             Dim snTypeStr = "0"
@@ -624,7 +624,7 @@ Namespace UTSModule.DbConnect
             Dim condition As String = $"`{OrderInternalTable.ColNames.ID}` = {result.OrderID}"
             If (station.ArtworkOrder = 1) Then
                 If (orderManager.OrderStatus > OrderStatusEnum.SnRules) Then Exit Sub
-                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", "4")
+                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", CInt(OrderStatusEnum.ProductionPlan).ToString)
                 cmd = db.CmdHelper.DbUpdate(dbName, OrderInternalTable.TableName, field, condition)
                 db.ExecuteNonQuery(cmd)
                 orderManager.OrderStatus = OrderStatusEnum.ProductionPlan
@@ -649,7 +649,7 @@ Namespace UTSModule.DbConnect
             Dim condition As String = $"`{OrderInternalTable.ColNames.ID}` = {result.OrderID}"
             If (station.ArtworkOrder = 1) Then
                 If (orderManager.OrderStatus > OrderStatusEnum.SnRules) Then Exit Sub
-                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", "4")
+                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", CInt(OrderStatusEnum.ProductionPlan).ToString)
                 cmd = db.CmdHelper.DbUpdate(localDb, OrderInternalTable.TableName, field, condition)
                 db.ExecuteNonQuery(cmd)
                 orderManager.OrderStatus = OrderStatusEnum.ProductionPlan
