@@ -42,8 +42,7 @@ Namespace UTSModule.DbConnect
 
         Public Shared Function SearchRowCount(ByVal db As DbExecutor, ByVal tbName As String, Optional ByVal condition As String = "") As Integer
             Dim cmd As String = db.CmdHelper.SearchCount(tbName, condition)
-            Dim count As Integer = db.ExecuteScalar(cmd)
-            Return count
+            Return db.ExecuteScalar(cmd)
         End Function
 
         Public Shared Sub UtsCreateTestLogTableToLocal(projectIndex As Integer, stationIndex As Integer)
@@ -209,13 +208,13 @@ Namespace UTSModule.DbConnect
         Public Shared Sub UtsAddColsToLocal(ByVal db As DbExecutor, ByVal dbName As String, ByVal tbName As String, ByVal field As Dictionary(Of String, String), Optional ByVal saveCache As Boolean = True)
             Dim localDb = UtsFilterDbName(db.DatabaseType, dbName)
             Dim remoteDb = dbName
-            For Each 欄位 In field
-                db.ExecuteNonQuery(db.CmdHelper.DbAddCol(localDb, tbName, 欄位.Key, 欄位.Value, True))
+            For Each keyValuePair In field
+                db.ExecuteNonQuery(db.CmdHelper.DbAddCol(localDb, tbName, keyValuePair.Key, keyValuePair.Value, True))
                 If saveCache = False Then
                     Continue For
                 End If
                 Dim remoteCmdHelper As DbCmdHelper = DbCmdHelper.CreateCmdHelper(UtsDb.RemoteDbType)
-                SaveCmdStringToCacheTable(db, remoteCmdHelper.DbAddCol(remoteDb, tbName, 欄位.Key, 欄位.Value, True))
+                SaveCmdStringToCacheTable(db, remoteCmdHelper.DbAddCol(remoteDb, tbName, keyValuePair.Key, keyValuePair.Value, True))
             Next
         End Sub
 
@@ -437,7 +436,7 @@ Namespace UTSModule.DbConnect
 
             db.ClearDbParameter()
             db.AddDbParameter(DbType.AnsiString, "barcode", result.DUT_SN)
-            Dim condition As String = $"`{SnListTable.ColNames.BarCode}` = @barcode and `{SnListTable.ColNames.SnType}` = " & 2
+            Dim condition As String = $"`{SnListTable.ColNames.BarCode}` = @barcode and `{SnListTable.ColNames.SnType}` = " & CInt(ProcessStation.SnTypeEnum.Test)
             Dim cmd As String = db.CmdHelper.DbSearchCount(dbName, SnListTable.TableName, condition)
             If db.ExecuteScalar(cmd) > 0 Then Exit Sub
             Dim snTypeStr = "0"
@@ -625,7 +624,7 @@ Namespace UTSModule.DbConnect
             Dim condition As String = $"`{OrderInternalTable.ColNames.ID}` = {result.OrderID}"
             If (station.ArtworkOrder = 1) Then
                 If (orderManager.OrderStatus > OrderStatusEnum.SnRules) Then Exit Sub
-                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", "4")
+                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", CInt(OrderStatusEnum.ProductionPlan).ToString)
                 cmd = db.CmdHelper.DbUpdate(dbName, OrderInternalTable.TableName, field, condition)
                 db.ExecuteNonQuery(cmd)
                 orderManager.OrderStatus = OrderStatusEnum.ProductionPlan
@@ -650,7 +649,7 @@ Namespace UTSModule.DbConnect
             Dim condition As String = $"`{OrderInternalTable.ColNames.ID}` = {result.OrderID}"
             If (station.ArtworkOrder = 1) Then
                 If (orderManager.OrderStatus > OrderStatusEnum.SnRules) Then Exit Sub
-                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", "4")
+                field.Add($"{OrderInternalTable.ColNames.OrderStatus}", CInt(OrderStatusEnum.ProductionPlan).ToString)
                 cmd = db.CmdHelper.DbUpdate(localDb, OrderInternalTable.TableName, field, condition)
                 db.ExecuteNonQuery(cmd)
                 orderManager.OrderStatus = OrderStatusEnum.ProductionPlan
@@ -1359,8 +1358,7 @@ Namespace UTSModule.DbConnect
             Using webResponse As WebResponse = request.GetResponse()
                 Dim webStream As Stream = webResponse.GetResponseStream()
                 Dim responseReader As StreamReader = New StreamReader(webStream)
-                Dim response As String = responseReader.ReadToEnd()
-                Return response
+                Return responseReader.ReadToEnd()
             End Using
         End Function
 
