@@ -27,8 +27,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
         End Enum
 
         ''' <summary>
-        ''' The Run_ methods match these values as literals (1 for regroup, 2 for split), so
-        ''' renumbering them here changes nothing there.
+        ''' The Run_ methods match the Element_Convet_Mode parameter against these values.
         ''' </summary>
         Private Enum ElementConvetModeEnum
             ElementConvetModeEnum_FixedLenght_Front_Fill_Zero = 1   ' 最小固定长度，不足时在前面填0
@@ -220,10 +219,9 @@ Namespace UTSModule.Test.Command.ConverterCommand
                 strOperatorStringAry = Split(strSourceString, strSymbol_Of_Split)
                 ReDim strOutputStringAry(strOperatorStringAry.Count)
 
-                ' Only mode 2 is accepted here. The case uses the literal, so it must stay equal
-                ' to FormatMode_Split_String_GetElement_By_Idx.
+                ' Only mode 2, FormatMode_Split_String_GetElement_By_Idx, is accepted here.
                 Select Case Val(strElemnetConvetMode)
-                    Case 2  'ElementConvetModeEnum.FormatMode_Split_String_GetElement_By_Idx
+                    Case ElementConvetModeEnum.FormatMode_Split_String_GetElement_By_Idx
                         ' retIdx is zero-based. An index past the last element leaves the output
                         ' as the caller passed it and still returns True. A negative index throws
                         ' and is reported through the Catch.
@@ -268,7 +266,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                     ' The mode is checked for each element, so any mode other than 1 fails on the
                     ' first element and nothing is output.
                     Select Case Val(strElement_Convet_Mode)
-                        Case 1  'ElementConvetModeEnum.ElementConvetModeEnum_FixedLenght_Front_Fill_Zero
+                        Case ElementConvetModeEnum.ElementConvetModeEnum_FixedLenght_Front_Fill_Zero
                             ' An empty length format pads to three digits.
                             strOutputStringAry(idx) = Format$(Val(strOperatorStringAry(idx)), If(String.IsNullOrEmpty(strLength_Format), "000", strLength_Format)).ToString
                         Case Else
