@@ -243,7 +243,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                 Return True
             Catch ex As Exception
                 strOutputString = ""
-                strErrMsg = ex.Message.ToString
+                strErrMsg = ex.Message
                 Return False
             End Try
 
@@ -268,7 +268,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                     Select Case Val(strElement_Convet_Mode)
                         Case ElementConvetModeEnum.ElementConvetModeEnum_FixedLenght_Front_Fill_Zero
                             ' An empty length format pads to three digits.
-                            strOutputStringAry(idx) = Format$(Val(strOperatorStringAry(idx)), If(String.IsNullOrEmpty(strLength_Format), "000", strLength_Format)).ToString
+                            strOutputStringAry(idx) = Format$(Val(strOperatorStringAry(idx)), If(String.IsNullOrEmpty(strLength_Format), "000", strLength_Format))
                         Case Else
                             strOutputString = ""
                             strErrMsg = "Element_Convet_Mode 参数不正确"
@@ -289,7 +289,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                 Return True
             Catch ex As Exception
                 strOutputString = ""
-                strErrMsg = ex.Message.ToString
+                strErrMsg = ex.Message
                 Return False
             End Try
 
