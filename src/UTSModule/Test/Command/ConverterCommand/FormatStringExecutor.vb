@@ -210,14 +210,12 @@ Namespace UTSModule.Test.Command.ConverterCommand
                                                     ByRef strOutputString As String, ByRef strErrMsg As String) As Boolean
 
             Dim strOperatorStringAry() As String
-            Dim strOutputStringAry() As String
             Dim retIdx As Integer = Val(strReturnIdx)
 
 
             Try
                 ' Split with an empty delimiter returns the whole source as a single element.
                 strOperatorStringAry = Split(strSourceString, strSymbol_Of_Split)
-                ReDim strOutputStringAry(strOperatorStringAry.Count)
 
                 ' Only mode 2, FormatMode_Split_String_GetElement_By_Idx, is accepted here.
                 Select Case Val(strElemnetConvetMode)
@@ -228,8 +226,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                         If retIdx < strOperatorStringAry.Count Then
                             ' Spaces around the chosen element are trimmed, e.g. "A, B ,C" split
                             ' by "," with index 1 gives "B".
-                            Dim sTemp As String = Trim(strOperatorStringAry(retIdx))
-                            strOutputString = sTemp
+                            strOutputString = Trim(strOperatorStringAry(retIdx))
                             strErrMsg = ""
                         End If
                     Case Else
