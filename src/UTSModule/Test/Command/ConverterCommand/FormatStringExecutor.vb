@@ -117,10 +117,9 @@ Namespace UTSModule.Test.Command.ConverterCommand
 
             Dim strInput As String = strSourceString
             Dim intSymbol_Of_Split As Integer = Val(strSymbol_Of_Split)
-            ' intElement_Convet_Mode holds the lower length bound and intLength_Min the upper one.
             ' Val turns empty or non-numeric text into 0.
-            Dim intElement_Convet_Mode As Integer = Val(strLen_Of_SplitByFixedLength)
-            Dim intLength_Min As Integer = Val(strElement_Convet_Mode)
+            Dim intLength_Min As Integer = Val(strLen_Of_SplitByFixedLength)
+            Dim intLength_Max As Integer = Val(strElement_Convet_Mode)
             Dim intLength_Format As Integer = Val(strLength_Format)
 
             Dim intPos As Integer = 0
@@ -137,7 +136,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
             If intSymbol_Of_Split > 0 Then
                 ' Both bounds are inclusive. With minimum 4 and maximum 8, "ABC" and "ABCDEFGHI"
                 ' fail and "ABCD" passes. A maximum of 0 rejects every non-empty string.
-                If strInput.Length < intElement_Convet_Mode OrElse strInput.Length > intLength_Min Then
+                If strInput.Length < intLength_Min OrElse strInput.Length > intLength_Max Then
                     strOutputString = "FALSE"
                     strErrMsg = "字符串长度不正确"
                     CommandReturn.ExecuteResult = False
