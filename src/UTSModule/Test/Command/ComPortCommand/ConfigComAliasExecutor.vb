@@ -20,15 +20,13 @@ Namespace UTSModule.Test.Command.ComPortCommand
         Public Overrides Function Execute() As TestCommandReturn
             For Each cp As ComPort In _portList
                 If cp.NameEqual(_portName) = True Then
-                    Dim temp As ComPort = cp
-                    temp.PortAlias = _portAlias
+                    cp.PortAlias = _portAlias
                     CommandReturn.ExecuteResultTipString = "串口重命名成功"
                     CommandReturn.ExecuteResult = True
                     Return CommandReturn
                 End If
                 If cp.AliasEqual(_portAlias) = True Then
-                    Dim temp As ComPort = cp
-                    temp.PortAlias = String.Empty
+                    cp.PortAlias = String.Empty
                 End If
             Next
 
