@@ -188,8 +188,7 @@ Namespace UTSModule.Test.Command.SystemCommand
 					Else
 						CommandReturn.ExecuteResult = False
 						CommandReturn.RecordValue = ""
-						Dim str = ($"返回值 {InputBox_InputString},长度：{InputBox_InputString.Length}, 逐字符格式匹配失败,匹配模式： {Char_VerfiyMode} ")
-						CommandReturn.ExecuteResultTipString = str
+						CommandReturn.ExecuteResultTipString = $"返回值 {InputBox_InputString},长度：{InputBox_InputString.Length}, 逐字符格式匹配失败,匹配模式： {Char_VerfiyMode} "
 					End If
 				Else
 
