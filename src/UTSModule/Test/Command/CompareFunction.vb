@@ -332,8 +332,8 @@ Public Class CompareFunction
         Dim l_2 As String
         Dim h_2 As String
 
-        Dim tmpboolL As Boolean = False
-        Dim tmpboolL_2 As Boolean = False
+        Dim inRange As Boolean = False
+        Dim inRange_2 As Boolean = False
 
         ' 只有第一个值在空的状况下做判断
         If param.Count = 0 Then
@@ -362,15 +362,15 @@ Public Class CompareFunction
                 h_2 = If(i >= arrayH_2.Count, String.Empty, arrayH_2(i))
             End If
 
-            tmpboolL = DoubleCompare(param(i), l, h)
-            tmpboolL_2 = DoubleCompare(param(i), l_2, h_2)
+            inRange = DoubleCompare(param(i), l, h)
+            inRange_2 = DoubleCompare(param(i), l_2, h_2)
 
             If String.IsNullOrEmpty(l_2) AndAlso String.IsNullOrEmpty(h_2) Then
-                If Not tmpboolL Then
+                If Not inRange Then
                     Return False
                 End If
             Else
-                If Not tmpboolL AndAlso Not tmpboolL_2 Then
+                If Not inRange AndAlso Not inRange_2 Then
                     Return False
                 End If
             End If
