@@ -264,8 +264,7 @@ Public Class CompareFunction
             Dim l = If(i >= arrayL.Count, String.Empty, arrayL(i))
             Dim h = If(i >= arrayH.Count, String.Empty, arrayH(i))
 
-            Dim result = StringCompare(param(i), l, h)
-            If Not result Then
+            If Not StringCompare(param(i), l, h) Then
                 Return False
             End If
         Next
@@ -430,8 +429,7 @@ Public Class CompareFunction
             Dim l = If(i >= arrayL.Count, String.Empty, arrayL(i))
             Dim h = If(i >= arrayH.Count, String.Empty, arrayH(i))
 
-            Dim result = IntegerCompare(param(i), l, h)
-            If Not result Then
+            If Not IntegerCompare(param(i), l, h) Then
                 Return False
             End If
         Next
