@@ -32,15 +32,13 @@ Public Class CombindRecordCommand
         CommandReturn.ExecuteResult = True
         CommandReturn.RecordValue = "True"
 
-        Dim tmp0, cmd1, cmd2 As String
+        Dim tmp0, cmd1 As String
         tmp0 = _filedNames(0).Replace("`", "``")
         cmd1 = String.Format("t1.`{0}` = t2.`{1}`", tmp0, tmp0)
         For i As Integer = 1 To _filedNames.Count - 1
             tmp0 = _filedNames(i).Replace("`", "``")
             cmd1 = cmd1 & String.Format(",t1.`{0}` = t2.`{1}` ", tmp0, tmp0)
         Next
-
-        cmd2 = String.Empty
 
         Using dbExecutor As New DbExecutor(UtsDb.RemoteDbType, UtsDb.RemoteConnString)
             Dim cmdstr As String = String.Format("UPDATE `{0}`.`{1}` t1 JOIN `{2}`.`{3}` t2 On t2.`{4}` = '{5}' SET {6} WHERE t1.`{7}` = '{8}';",
