@@ -32,18 +32,18 @@ Public Class CombindRecordCommand
         CommandReturn.ExecuteResult = True
         CommandReturn.RecordValue = "True"
 
-        Dim tmp0, cmd1 As String
-        tmp0 = _filedNames(0).Replace("`", "``")
-        cmd1 = String.Format("t1.`{0}` = t2.`{1}`", tmp0, tmp0)
+        Dim fieldName, setClause As String
+        fieldName = _filedNames(0).Replace("`", "``")
+        setClause = String.Format("t1.`{0}` = t2.`{1}`", fieldName, fieldName)
         For i As Integer = 1 To _filedNames.Count - 1
-            tmp0 = _filedNames(i).Replace("`", "``")
-            cmd1 = cmd1 & String.Format(",t1.`{0}` = t2.`{1}` ", tmp0, tmp0)
+            fieldName = _filedNames(i).Replace("`", "``")
+            setClause = setClause & String.Format(",t1.`{0}` = t2.`{1}` ", fieldName, fieldName)
         Next
 
         Using dbExecutor As New DbExecutor(UtsDb.RemoteDbType, UtsDb.RemoteConnString)
             Dim cmdstr As String = String.Format("UPDATE `{0}`.`{1}` t1 JOIN `{2}`.`{3}` t2 On t2.`{4}` = '{5}' SET {6} WHERE t1.`{7}` = '{8}';",
                     UtsDb.RemotePrivateDb, DbTableModel.Customer.SnListTable.TableName, UtsDb.RemotePrivateDb, DbTableModel.Customer.SnListTable.TableName,
-                    DbTableModel.Customer.SnListTable.ColNames.BarCode, Replace(Replace(_dutSn2, "\", "\\"), "'", "''"), cmd1, DbTableModel.Customer.SnListTable.ColNames.BarCode, Replace(Replace(_dutSn, "\", "\\"), "'", "''"))
+                    DbTableModel.Customer.SnListTable.ColNames.BarCode, Replace(Replace(_dutSn2, "\", "\\"), "'", "''"), setClause, DbTableModel.Customer.SnListTable.ColNames.BarCode, Replace(Replace(_dutSn, "\", "\\"), "'", "''"))
             '缓储 SQL 命令 方便调试
             Try
                 dbExecutor.Open()
