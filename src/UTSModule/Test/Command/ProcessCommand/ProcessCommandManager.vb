@@ -66,9 +66,9 @@ Public Class ProcessCommandManager
                     Try
                         ' GetProcessById throws if the process has already exited, and that
                         ' message is appended to the result.
-                        Dim command As Process = Process.GetProcessById(pId)
-                        If Not command Is Nothing Then
-                            command.Kill()
+                        Dim proc As Process = Process.GetProcessById(pId)
+                        If Not proc Is Nothing Then
+                            proc.Kill()
                         End If
                     Catch ex As Exception
                         result = result & $",{ex.Message}"
