@@ -27,8 +27,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
         End Enum
 
         ''' <summary>
-        ''' The Run_ methods match these values as literals (1 for regroup, 2 for split), so
-        ''' renumbering them here changes nothing there.
+        ''' The Run_ methods match the Element_Convet_Mode parameter against these values.
         ''' </summary>
         Private Enum ElementConvetModeEnum
             ElementConvetModeEnum_FixedLenght_Front_Fill_Zero = 1   ' 最小固定长度，不足时在前面填0
@@ -118,10 +117,9 @@ Namespace UTSModule.Test.Command.ConverterCommand
 
             Dim strInput As String = strSourceString
             Dim intSymbol_Of_Split As Integer = Val(strSymbol_Of_Split)
-            ' intElement_Convet_Mode holds the lower length bound and intLength_Min the upper one.
             ' Val turns empty or non-numeric text into 0.
-            Dim intElement_Convet_Mode As Integer = Val(strLen_Of_SplitByFixedLength)
-            Dim intLength_Min As Integer = Val(strElement_Convet_Mode)
+            Dim intLength_Min As Integer = Val(strLen_Of_SplitByFixedLength)
+            Dim intLength_Max As Integer = Val(strElement_Convet_Mode)
             Dim intLength_Format As Integer = Val(strLength_Format)
 
             Dim intPos As Integer = 0
@@ -138,7 +136,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
             If intSymbol_Of_Split > 0 Then
                 ' Both bounds are inclusive. With minimum 4 and maximum 8, "ABC" and "ABCDEFGHI"
                 ' fail and "ABCD" passes. A maximum of 0 rejects every non-empty string.
-                If strInput.Length < intElement_Convet_Mode OrElse strInput.Length > intLength_Min Then
+                If strInput.Length < intLength_Min OrElse strInput.Length > intLength_Max Then
                     strOutputString = "FALSE"
                     strErrMsg = "字符串长度不正确"
                     CommandReturn.ExecuteResult = False
@@ -211,27 +209,23 @@ Namespace UTSModule.Test.Command.ConverterCommand
                                                     ByRef strOutputString As String, ByRef strErrMsg As String) As Boolean
 
             Dim strOperatorStringAry() As String
-            Dim strOutputStringAry() As String
             Dim retIdx As Integer = Val(strReturnIdx)
 
 
             Try
                 ' Split with an empty delimiter returns the whole source as a single element.
                 strOperatorStringAry = Split(strSourceString, strSymbol_Of_Split)
-                ReDim strOutputStringAry(strOperatorStringAry.Count)
 
-                ' Only mode 2 is accepted here. The case uses the literal, so it must stay equal
-                ' to FormatMode_Split_String_GetElement_By_Idx.
+                ' Only mode 2, FormatMode_Split_String_GetElement_By_Idx, is accepted here.
                 Select Case Val(strElemnetConvetMode)
-                    Case 2  'ElementConvetModeEnum.FormatMode_Split_String_GetElement_By_Idx
+                    Case ElementConvetModeEnum.FormatMode_Split_String_GetElement_By_Idx
                         ' retIdx is zero-based. An index past the last element leaves the output
                         ' as the caller passed it and still returns True. A negative index throws
                         ' and is reported through the Catch.
                         If retIdx < strOperatorStringAry.Count Then
                             ' Spaces around the chosen element are trimmed, e.g. "A, B ,C" split
                             ' by "," with index 1 gives "B".
-                            Dim sTemp As String = Trim(strOperatorStringAry(retIdx))
-                            strOutputString = sTemp
+                            strOutputString = Trim(strOperatorStringAry(retIdx))
                             strErrMsg = ""
                         End If
                     Case Else
@@ -245,7 +239,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                 Return True
             Catch ex As Exception
                 strOutputString = ""
-                strErrMsg = ex.Message.ToString
+                strErrMsg = ex.Message
                 Return False
             End Try
 
@@ -268,9 +262,9 @@ Namespace UTSModule.Test.Command.ConverterCommand
                     ' The mode is checked for each element, so any mode other than 1 fails on the
                     ' first element and nothing is output.
                     Select Case Val(strElement_Convet_Mode)
-                        Case 1  'ElementConvetModeEnum.ElementConvetModeEnum_FixedLenght_Front_Fill_Zero
+                        Case ElementConvetModeEnum.ElementConvetModeEnum_FixedLenght_Front_Fill_Zero
                             ' An empty length format pads to three digits.
-                            strOutputStringAry(idx) = Format$(Val(strOperatorStringAry(idx)), If(String.IsNullOrEmpty(strLength_Format), "000", strLength_Format)).ToString
+                            strOutputStringAry(idx) = Format$(Val(strOperatorStringAry(idx)), If(String.IsNullOrEmpty(strLength_Format), "000", strLength_Format))
                         Case Else
                             strOutputString = ""
                             strErrMsg = "Element_Convet_Mode 参数不正确"
@@ -291,7 +285,7 @@ Namespace UTSModule.Test.Command.ConverterCommand
                 Return True
             Catch ex As Exception
                 strOutputString = ""
-                strErrMsg = ex.Message.ToString
+                strErrMsg = ex.Message
                 Return False
             End Try
 
