@@ -161,8 +161,8 @@ Namespace UTSModule.Test
                 If Not node.Action Then Continue For
                 _grd.AddItem("", True)
                 Dim i As Integer = _grd.Rows - 1
-                _grd.Cell(i, 2).Text = ReplaceString(node.RecordName, localVariable)
-                _grd.Cell(i, 1).Text = ReplaceString(node.Description, localVariable)
+                _grd.Cell(i, ColNames.Record).Text = ReplaceString(node.RecordName, localVariable)
+                _grd.Cell(i, ColNames.Description).Text = ReplaceString(node.Description, localVariable)
                 If isCallNode Then
                     If _callNodeList.ContainsKey(node) Then
                         _callNodeList(node).Add(i)
