@@ -30,8 +30,7 @@ Namespace UTSModule.Test
                 ' If the port is already open, close it first
                 If Comport.IsOpen Then Comport.Close()
 
-                Dim UtsCom = Comport
-                With UtsCom
+                With Comport
                     ' initialize the port
                     .PortName = portName
                     .BaudRate = baudRate
