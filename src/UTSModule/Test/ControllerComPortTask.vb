@@ -143,10 +143,10 @@ Namespace UTSModule.Test
         End Sub
         Private Sub UpdateKeyValue(obj As Object)
             Dim strKey = obj.ToString
-            Dim keyKey As UtsKeyValueEnum = UtsKeyValueEnum.None
+            Dim keyValue As UtsKeyValueEnum = UtsKeyValueEnum.None
             ' An unknown key name leaves the monitor value unchanged.
-            If [Enum].TryParse(strKey, keyKey) Then
-                StatusMonitor.UtsKeyValueMonitor.UtsKeyValue = keyKey
+            If [Enum].TryParse(strKey, keyValue) Then
+                StatusMonitor.UtsKeyValueMonitor.UtsKeyValue = keyValue
 
             End If
         End Sub
