@@ -439,27 +439,27 @@ Namespace UTSModule.Test
                 Return True
             End Function
             Private Function ReceiveData() As Byte()
-                Static l As Integer = 0
+                Static receiveBytes As Integer = 0
                 Try
-                    l = Comport.BytesToRead
+                    receiveBytes = Comport.BytesToRead
                 Catch ex As Exception
                     Console.WriteLine($"Controler BytesToRead Error:{ex.Message}")
                     Return {}
                 End Try
 
                 ' When BytesToRead is 0 this is an empty array, which DealReceivedData ignores.
-                Dim receiveBuffer(l - 1) As Byte
+                Dim receiveBuffer(receiveBytes - 1) As Byte
 
 
                 Try
-                    l = Comport.Read(receiveBuffer, 0, l)
+                    receiveBytes = Comport.Read(receiveBuffer, 0, receiveBytes)
                 Catch ex As Exception
                     Console.WriteLine($"Controler ReceiveData Error:{ex.Message}")
                     Return {}
                 End Try
 
                 ' Read may return fewer bytes than BytesToRead reported, so only those are kept.
-                ReDim Preserve receiveBuffer(l - 1)
+                ReDim Preserve receiveBuffer(receiveBytes - 1)
                 Return receiveBuffer
             End Function
             Private Sub ComPort_DataReceived(sender As Object, e As SerialDataReceivedEventArgs) Handles Comport.DataReceived
