@@ -442,22 +442,22 @@ Namespace UTSModule.Test
             ' ElseIf is evaluated until one holds, an Else runs unconditionally, and Then children
             ' are skipped. The scan stops at the first branch that runs, so an ElseIf placed after
             ' an Else is never evaluated.
-            For Each module1 As RowNode In node.RowNodes
+            For Each branch As RowNode In node.RowNodes
                 If cRet.ExecuteResult Then
-                    If module1.ControlType = "Then" Then
-                        ret = ExecuteModuleNode(module1, localVariable)
+                    If branch.ControlType = "Then" Then
+                        ret = ExecuteModuleNode(branch, localVariable)
                         Exit For
                     End If
                 Else
-                    Select Case module1.ControlType
+                    Select Case branch.ControlType
                         Case "ElseIf"
-                            cRet = ExecuteControlCondition(module1, localVariable)
+                            cRet = ExecuteControlCondition(branch, localVariable)
                             If cRet.ExecuteResult Then
-                                ret = ExecuteModuleNode(module1, localVariable)
+                                ret = ExecuteModuleNode(branch, localVariable)
                                 Exit For
                             End If
                         Case "Else"
-                            ret = ExecuteModuleNode(module1, localVariable)
+                            ret = ExecuteModuleNode(branch, localVariable)
                             Exit For
                         Case Else
                             Continue For
