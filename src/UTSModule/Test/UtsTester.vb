@@ -643,9 +643,9 @@ Namespace UTSModule.Test
                 needReplace = False
                 varName.Clear()
                 newString.Clear()
-                Dim e = cmd.Parameter(i)
-                For j As Integer = 0 To e.Length - 1
-                    Dim c = e(j)
+                Dim param = cmd.Parameter(i)
+                For j As Integer = 0 To param.Length - 1
+                    Dim c = param(j)
                     If c = "{"c Then
                         If needReplace = True Then
                             needReplace = False
