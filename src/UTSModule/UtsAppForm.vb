@@ -76,7 +76,7 @@ Public Class UtsAppForm
         stationPage.ShowForm(pages.TabPages(1))
     End Sub
 
-    Public Sub AddStatisticsObserver(observer As IProcessStation)
+    Public Sub AddStationObserver(observer As IProcessStation)
         If Not _stationObservers.Contains(observer) Then _stationObservers.Add(observer)
     End Sub
 

@@ -126,7 +126,7 @@ Public Class FrmStationDesign
         ' The shared app instance is initialised only once, as a Test station. Later forms reuse
         ' it.
         _utsApp = UtsAppForm.CreateSingleton()
-        _utsApp.AddStatisticsObserver(Me)
+        _utsApp.AddStationObserver(Me)
         Try
             If _utsApp.IsInitialized = False Then
                 _utsApp.Initialize(ProcessStation.StationTypeEnum.Test)
