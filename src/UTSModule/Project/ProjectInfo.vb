@@ -124,10 +124,10 @@ Namespace UTSModule.Project
                     If String.IsNullOrWhiteSpace(Me.ImageName) Then Return Nothing
                     SyncLock _initLock
                         If Me._masterImg Is Nothing Then
-                            Dim localImagePath01 As String = UtsPath.ProductMasterImagePath(Me.ImageName)
-                            If Not File.Exists(localImagePath01) Then
+                            Dim localMasterImagePath As String = UtsPath.ProductMasterImagePath(Me.ImageName)
+                            If Not File.Exists(localMasterImagePath) Then
                                 Try
-                                    UtsFtp.CreateObject.FtpDownload(UtsPath.RemoteProductMasterImagePath(Me.ImageName), localImagePath01)
+                                    UtsFtp.CreateObject.FtpDownload(UtsPath.RemoteProductMasterImagePath(Me.ImageName), localMasterImagePath)
                                 Catch ex As Exception
                                     Console.WriteLine($"下载产品原图失败,{ex.Message}")
                                     ' A failed download leaves _masterImg as Nothing, so the next
@@ -136,7 +136,7 @@ Namespace UTSModule.Project
                                 End Try
                             End If
                             Try
-                                Me._masterImg = ImageProcessor.ImageProcessor.GetBitmapImage(localImagePath01)
+                                Me._masterImg = ImageProcessor.ImageProcessor.GetBitmapImage(localMasterImagePath)
                             Catch ex As Exception
                                 ' A file that cannot be read as a bitmap also yields Nothing, and
                                 ' the load is retried on the next access.
@@ -165,10 +165,10 @@ Namespace UTSModule.Project
 
                     SyncLock _initLock
                         If Me._previewImg Is Nothing Then
-                            Dim localImagePath02 As String = UtsPath.ProductPreviewImagePath(Me.ImageName)
-                            If Not File.Exists(localImagePath02) Then
+                            Dim localPreviewImagePath As String = UtsPath.ProductPreviewImagePath(Me.ImageName)
+                            If Not File.Exists(localPreviewImagePath) Then
                                 Try
-                                    UtsFtp.CreateObject.FtpDownload(UtsPath.RemoteProductPreviewImagePath(Me.ImageName), localImagePath02)
+                                    UtsFtp.CreateObject.FtpDownload(UtsPath.RemoteProductPreviewImagePath(Me.ImageName), localPreviewImagePath)
                                 Catch ex As Exception
                                     Console.WriteLine($"下载产品预览图失败,{ex.Message}")
                                     Return Nothing
@@ -176,7 +176,7 @@ Namespace UTSModule.Project
                             End If
                             ' Unlike MasterImage, a failure to read the file here is not caught
                             ' and reaches the caller.
-                            Me._previewImg = ImageProcessor.ImageProcessor.GetBitmapImage(localImagePath02)
+                            Me._previewImg = ImageProcessor.ImageProcessor.GetBitmapImage(localPreviewImagePath)
                         End If
                     End SyncLock
                 End If
@@ -936,19 +936,19 @@ Namespace UTSModule.Project
         Private Sub SaveProjectImage(project As ProjectInfo)
             Directory.CreateDirectory(UtsPath.ProductMasterImageDirPath())
             Directory.CreateDirectory(UtsPath.ProductPreviewImageDirPath())
-            Dim localImagePath01 As String
-            Dim localImagePath02 As String
+            Dim localMasterImagePath As String
+            Dim localPreviewImagePath As String
             Dim ftpVar As UtsFtp = UtsFtp.CreateObject
 
-            localImagePath01 = UtsPath.ProductMasterImagePath(project.ImageName)
+            localMasterImagePath = UtsPath.ProductMasterImagePath(project.ImageName)
             ' Each image is saved to the local cache path before upload, so the local copy and the
             ' remote copy match.
-            project.MasterImage.Save(localImagePath01.Replace("\"c, IO.Path.DirectorySeparatorChar))
-            ftpVar.FtpUpload(UtsPath.RemoteProductMasterImagePath(project.ImageName), localImagePath01)
+            project.MasterImage.Save(localMasterImagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
+            ftpVar.FtpUpload(UtsPath.RemoteProductMasterImagePath(project.ImageName), localMasterImagePath)
 
-            localImagePath02 = UtsPath.ProductPreviewImagePath(project.ImageName)
-            project.PreviewImage.Save(localImagePath02.Replace("\"c, IO.Path.DirectorySeparatorChar))
-            ftpVar.FtpUpload(UtsPath.RemoteProductPreviewImagePath(project.ImageName), localImagePath02)
+            localPreviewImagePath = UtsPath.ProductPreviewImagePath(project.ImageName)
+            project.PreviewImage.Save(localPreviewImagePath.Replace("\"c, IO.Path.DirectorySeparatorChar))
+            ftpVar.FtpUpload(UtsPath.RemoteProductPreviewImagePath(project.ImageName), localPreviewImagePath)
 
         End Sub
 
