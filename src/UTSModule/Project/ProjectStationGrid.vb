@@ -23,7 +23,7 @@ Namespace UTSModule.Project
                 .Images.Clear()
                 .Rows = 1
                 ' Nine columns, one per ColNameEnum member before Max (Sn = 0 to PacketName = 8).
-                .Cols = 9
+                .Cols = ColNameEnum.Max
                 .DisplayRowNumber = True
                 .ExtendLastCol = True
                 .MultiSelect = False
@@ -57,22 +57,20 @@ Namespace UTSModule.Project
                         ' The grid starts with just the header row, so each station adds its own
                         ' row.
                         If r > .Rows - 1 Then .AddItem(String.Empty, True)
-                        ' The literal column numbers follow ColNameEnum (Name = 1 to PacketName =
-                        ' 8), so reordering the enum means changing them too.
-                        .Cell(r, 1).Text = s.Name
-                        .Cell(r, 2).Text = s.StationType.ToString
-                        .Cell(r, 5).Text = s.SnType.ToString
-                        .Cell(r, 4).Text = s.Description
-                        .Cell(r, 8).Text = s.Packet.FileName  '文件名
-                        .Cell(r, 6).Text = s.DevType
-                        .Cell(r, 7).Text = s.DevApp
+                        .Cell(r, ColNameEnum.Name).Text = s.Name
+                        .Cell(r, ColNameEnum.Type).Text = s.StationType.ToString
+                        .Cell(r, ColNameEnum.SnType).Text = s.SnType.ToString
+                        .Cell(r, ColNameEnum.Description).Text = s.Description
+                        .Cell(r, ColNameEnum.PacketName).Text = s.Packet.FileName  '文件名
+                        .Cell(r, ColNameEnum.DevType).Text = s.DevType
+                        .Cell(r, ColNameEnum.DevApp).Text = s.DevApp
 
                         If s.PreViewImage IsNot Nothing Then
                             ' Image keys are the running count ("0", "1", ...), and they stay
                             ' unique only because Images is cleared above.
                             Dim nIndex As String = .Images.Count.ToString
                             .Images.Add(s.PreViewImage, nIndex)
-                            .Cell(r, 3).SetImage(nIndex)
+                            .Cell(r, ColNameEnum.Preview).SetImage(nIndex)
                         End If
 
                         r += 1
