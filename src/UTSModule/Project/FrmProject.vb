@@ -155,17 +155,17 @@ Public Class FrmProject
         End If
 
         For index As Integer = 1 To GrdStations.Rows - 1
-            If String.IsNullOrEmpty(GrdStations.Cell(index, 1).Text) Then
-                GrdStations.Cell(index, 1).SetFocus()
+            If String.IsNullOrEmpty(GrdStations.Cell(index, ProjectStationGrid.ColNameEnum.Name).Text) Then
+                GrdStations.Cell(index, ProjectStationGrid.ColNameEnum.Name).SetFocus()
                 Throw New Exception("项目站名不能为空，如若未使用，请右键删除该站！")
             End If
-            If String.IsNullOrEmpty(GrdStations.Cell(index, 2).Text) Then
-                GrdStations.Cell(index, 2).SetFocus()
+            If String.IsNullOrEmpty(GrdStations.Cell(index, ProjectStationGrid.ColNameEnum.Type).Text) Then
+                GrdStations.Cell(index, ProjectStationGrid.ColNameEnum.Type).SetFocus()
                 Throw New Exception("项目类型不能为空，如若未使用，请右键删除该站！")
             End If
 
-            If String.IsNullOrEmpty(GrdStations.Cell(index, 5).Text) Then
-                GrdStations.Cell(index, 5).SetFocus()
+            If String.IsNullOrEmpty(GrdStations.Cell(index, ProjectStationGrid.ColNameEnum.SnType).Text) Then
+                GrdStations.Cell(index, ProjectStationGrid.ColNameEnum.SnType).SetFocus()
                 Throw New Exception("项目条码规则不能为空，如若未使用，请右键删除该站！")
             End If
         Next
@@ -234,7 +234,7 @@ Public Class FrmProject
 
                 ' Enum.Parse throws on text that is not a member name, and the save or release
                 ' handler reports it. A type change sets TypeChange, not InfoChanged.
-                Dim stationType As ProcessStation.StationTypeEnum = CInt([Enum].Parse(GetType(ProcessStation.StationTypeEnum), GrdStations.Cell(RowIndex, 2).Text))
+                Dim stationType As ProcessStation.StationTypeEnum = CInt([Enum].Parse(GetType(ProcessStation.StationTypeEnum), GrdStations.Cell(RowIndex, ProjectStationGrid.ColNameEnum.Type).Text))
                 If .StationType <> stationType Then
                     .StationType = stationType
                     .TypeChange = True
@@ -248,36 +248,36 @@ Public Class FrmProject
                     .InfoChanged = True
                 End If
 
-                Dim stattionName As String = GrdStations.Cell(RowIndex, 1).Text
+                Dim stattionName As String = GrdStations.Cell(RowIndex, ProjectStationGrid.ColNameEnum.Name).Text
                 If String.Compare(.Name, stattionName) <> 0 Then
                     .Name = stattionName
                     .InfoChanged = True
                 End If
 
-                Dim stationDescription As String = GrdStations.Cell(RowIndex, 4).Text
+                Dim stationDescription As String = GrdStations.Cell(RowIndex, ProjectStationGrid.ColNameEnum.Description).Text
                 If String.Compare(.Description, stationDescription) <> 0 Then
                     .Description = stationDescription
                     .InfoChanged = True
                 End If
 
-                Dim snType As ProcessStation.SnTypeEnum = CInt([Enum].Parse(GetType(ProcessStation.SnTypeEnum), GrdStations.Cell(RowIndex, 5).Text))
+                Dim snType As ProcessStation.SnTypeEnum = CInt([Enum].Parse(GetType(ProcessStation.SnTypeEnum), GrdStations.Cell(RowIndex, ProjectStationGrid.ColNameEnum.SnType).Text))
                 If .SnType <> snType Then
                     .SnType = snType
                     .InfoChanged = True
                 End If
 
-                Dim devType As String = GrdStations.Cell(RowIndex, 6).Text
+                Dim devType As String = GrdStations.Cell(RowIndex, ProjectStationGrid.ColNameEnum.DevType).Text
                 If String.Compare(.DevType, devType) <> 0 Then
                     .DevType = devType
                     .InfoChanged = True
                 End If
 
-                Dim devApp As String = GrdStations.Cell(RowIndex, 7).Text
+                Dim devApp As String = GrdStations.Cell(RowIndex, ProjectStationGrid.ColNameEnum.DevApp).Text
                 If String.Compare(.DevApp, devApp) <> 0 Then
                     .DevApp = devApp
                     .InfoChanged = True
                 End If
-                Dim packetName As String = GrdStations.Cell(RowIndex, 8).Text
+                Dim packetName As String = GrdStations.Cell(RowIndex, ProjectStationGrid.ColNameEnum.PacketName).Text
                 If String.Compare(.Packet.FileName, packetName) <> 0 Then
                     .Packet.FileName = packetName
                     .InfoChanged = True
@@ -346,7 +346,7 @@ Public Class FrmProject
 
     Private Sub GrdStations_ButtonClick(ByVal sender As Object, ByVal e As FlexCell.Grid.ButtonClickEventArgs) Handles GrdStations.ButtonClick
         Select Case e.Col
-            Case 8 'packet file
+            Case ProjectStationGrid.ColNameEnum.PacketName 'packet file
                 ' The row's station becomes the main window's current station, with a new packet
                 ' when it has none yet and its released one loaded otherwise.
                 Try
@@ -375,7 +375,7 @@ Public Class FrmProject
     ''' </summary>
     Public Sub UpdateStationPacketName(ByVal station As ProcessStation)
         If _userProject Is Nothing OrElse Not _userProject.Station.Contains(station) Then Exit Sub
-        GrdStations.Cell(_userProject.Station.IndexOf(station) + 1, 8).Text = station.Packet.FileName
+        GrdStations.Cell(_userProject.Station.IndexOf(station) + 1, ProjectStationGrid.ColNameEnum.PacketName).Text = station.Packet.FileName
     End Sub
 
     ''' <summary>
@@ -393,7 +393,7 @@ Public Class FrmProject
         End If
         ' A row with an empty name is dropped from the list only, with no prompt. A named row is
         ' first queued in DeleteStation, and the dialog warns that the database will remove it.
-        If GrdStations.Cell(GrdStations.Selection.FirstRow, 1).Text.Length = 0 Then
+        If GrdStations.Cell(GrdStations.Selection.FirstRow, ProjectStationGrid.ColNameEnum.Name).Text.Length = 0 Then
             _userProject.Station.RemoveAt(GrdStations.Selection.FirstRow - 1)
             GrdStations.Selection.DeleteByRow()
         Else
@@ -503,15 +503,15 @@ Public Class FrmProject
             ' A cell that already has an image reuses its key, after the old image is removed.
             ' Otherwise the key is the current image count; with 2 images the new key is "2".
             Dim key As String
-            If String.IsNullOrEmpty(GrdStations.Cell(rowIndex, 3).ImageKey) Then
+            If String.IsNullOrEmpty(GrdStations.Cell(rowIndex, ProjectStationGrid.ColNameEnum.Preview).ImageKey) Then
                 key = GrdStations.Images.Count.ToString
             Else
-                key = GrdStations.Cell(rowIndex, 3).ImageKey
+                key = GrdStations.Cell(rowIndex, ProjectStationGrid.ColNameEnum.Preview).ImageKey
                 GrdStations.Images.Remove(key)
             End If
 
             GrdStations.Images.Add(_userProject.Station(rowIndex - 1).PreViewImage, key)
-            GrdStations.Cell(rowIndex, 3).SetImage(key)
+            GrdStations.Cell(rowIndex, ProjectStationGrid.ColNameEnum.Preview).SetImage(key)
         End Using
 
     End Sub
