@@ -71,7 +71,7 @@ Public Class InternalOrderManager
         Dim orderStatusStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.OrderStatus.ToString).ToString
         If Not Integer.TryParse(orderStatusStr, OrderStatus) Then
             ' An unreadable status falls back to 4, not -1.
-            OrderStatus = 4
+            OrderStatus = OrderStatusEnum.ProductionPlan
         End If
 
         Dim companyIDStr As String = queryTable.Rows(0)(OrderInternalTable.ColNames.CompanyID.ToString).ToString
