@@ -68,9 +68,9 @@ Namespace UTSModule.Project
                         If s.PreViewImage IsNot Nothing Then
                             ' Image keys are the running count ("0", "1", ...), and they stay
                             ' unique only because Images is cleared above.
-                            Dim nIndex As String = .Images.Count.ToString
-                            .Images.Add(s.PreViewImage, nIndex)
-                            .Cell(r, ColNameEnum.Preview).SetImage(nIndex)
+                            Dim imageKey As String = .Images.Count.ToString
+                            .Images.Add(s.PreViewImage, imageKey)
+                            .Cell(r, ColNameEnum.Preview).SetImage(imageKey)
                         End If
 
                         r += 1
