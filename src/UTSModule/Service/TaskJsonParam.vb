@@ -295,11 +295,11 @@ Public Class TaskJsonSettings
     Private ReadOnly _retain As Boolean ' true 保留字段 false 剔除字段
 
     ''' <summary>实例化 TaskJsonSettings 并设置序列化字段</summary>
-    ''' <param name="name2">需要序列化的字段名称</param>
-    ''' <param name="retain2">true序列化指定字段, false序列化剩余字段 (默认为序列化指定字段)</param>
-    Public Sub New(name2 As String(), Optional retain2 As Boolean = True)
-        _name = name2
-        _retain = retain2
+    ''' <param name="names">需要序列化的字段名称</param>
+    ''' <param name="retain">true序列化指定字段, false序列化剩余字段 (默认为序列化指定字段)</param>
+    Public Sub New(names As String(), Optional retain As Boolean = True)
+        _name = names
+        _retain = retain
     End Sub
 
     ''' <summary>Json序列化属性拦截器 用以过滤实体类需要序列化的字段</summary>
