@@ -66,10 +66,10 @@ Namespace DebugLog
             WriteLog(ApplicationLog.LogTypes.Error, sb.ToString)
         End Sub
 
-        Public Shared Sub WriteDebugLog1(ByVal msg As String)
+        Public Shared Sub WriteDebugLogToTypeFile(ByVal msg As String)
             ' Goes to a file named after the level, Debug_yyyyMMdd.Log, not the prefixed
             ' application log.
-            WriteLog1(ApplicationLog.LogTypes.Debug.ToString, msg.ToString)
+            WriteLogToTypeFile(ApplicationLog.LogTypes.Debug.ToString, msg.ToString)
         End Sub
 
         Public Shared Sub WriteDebugLog(ByVal msg As String)
@@ -115,7 +115,7 @@ Namespace DebugLog
             End SyncLock
         End Sub
 
-        Public Overloads Shared Sub WriteLog1(ByVal logType As String, ByVal msg As String)
+        Public Overloads Shared Sub WriteLogToTypeFile(ByVal logType As String, ByVal msg As String)
             SyncLock LogLock
                 Try
                     Dim sb As New StringBuilder()
