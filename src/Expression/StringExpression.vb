@@ -32,7 +32,7 @@ Public Class StringExpression
 		Dim ch As Char
 		Dim con As Integer = 0
 		Dim temp As String = ""
-		Dim aaa As String
+		Dim indexText As String
 		Dim index As Integer
 		For i As Integer = 0 To expressionString.Length - 1
 			If expressionString(i) <> "B"c Then
@@ -54,8 +54,8 @@ Public Class StringExpression
 			If con <= 0 Then
 				Return ""
 			End If
-			aaa = Mid(expressionString, i + 1 + 1, con)
-			index = Convert.ToInt32(aaa)
+			indexText = Mid(expressionString, i + 1 + 1, con)
+			index = Convert.ToInt32(indexText)
 			If index > (buf.Length - 1) Then
 				Return ""
 			End If
