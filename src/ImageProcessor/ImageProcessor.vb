@@ -136,8 +136,7 @@ Public Class ImageProcessor
 		param.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Quality, CLng(quality))
 		Dim stream As New IO.MemoryStream()
 		bitmap.Save(stream, encoding, param)
-		Dim newBitmap As New Bitmap(stream)
-		Return newBitmap
+		Return New Bitmap(stream)
 	End Function
 
 	Public Shared Function GetImageEncoders() As Dictionary(Of String, Imaging.ImageCodecInfo)
