@@ -147,11 +147,11 @@ Public Class LoginForm
         InitConnectParams()
     End Sub
 
-    Private Sub ChkKeepPwd_CheckedChanged(sender As Object, e As EventArgs) Handles ChkRememb.CheckedChanged
+    Private Sub ChkRememb_CheckedChanged(sender As Object, e As EventArgs) Handles ChkRememb.CheckedChanged
         Me._isRecordPassWord = Me.ChkRememb.Checked
     End Sub
 
-    Private Sub Chk_AutoLogin_CheckedChanged(sender As Object, e As EventArgs) Handles ChkAutoLogin.CheckedChanged
+    Private Sub ChkAutoLogin_CheckedChanged(sender As Object, e As EventArgs) Handles ChkAutoLogin.CheckedChanged
         Me._isAutoLogin = Me.ChkAutoLogin.Checked
     End Sub
 
